@@ -39,6 +39,22 @@ Public Class MRUFileManager
 
   End Sub
 
+  ''' <summary>
+  ''' Writes the list back in the format the constructor reads, the most recent file first.
+  ''' </summary>
+  Public Sub Save()
+    _xdoc.LoadXml("<mru />")
+    Dim i As Integer = 0
+    For Each pth As String In Me
+      If i = MAX_ITEMS Then Exit For
+      Dim el As XmlElement = _xdoc.CreateElement("file")
+      el.SetAttribute("name", pth)
+      _xdoc.DocumentElement.AppendChild(el)
+      i += 1
+    Next
+    _xdoc.Save(_path)
+  End Sub
+
   Public Sub AddFile(ByVal pth As String)
     ' Removing first keeps the path unique and moves it to the top.
     RemoveFile(pth)

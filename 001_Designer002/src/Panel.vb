@@ -268,7 +268,7 @@ Public Class Panel
     ''' <summary>Let elments load inner text.  Example: document can load source file(s) here </summary>
     ''' <param name="xnPanel">XmlNode to load inner text from</param>
     ''' <remarks>Panel will load its options</remarks>
-    Friend Overrides Sub LoadInnerText(ByVal xnPanel As Xml.XmlNode)
+    Friend Overrides Sub LoadInnerText(ByVal xnPanel As System.Xml.XmlNode)
         ' Options are appended to the existing collection, which is not cleared first. A missing
         ' options element leaves it unchanged.
         Dim xnOption As XmlNode, xnOptions As XmlNode = xnPanel.SelectSingleNode("options")

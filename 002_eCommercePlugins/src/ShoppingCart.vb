@@ -70,7 +70,7 @@ Public Class ShoppingCart
             Else
                 doc = bk.Item(targInfo.DocUID)
             End If
-            Dim record As Xml.XmlNode
+            Dim record As System.Xml.XmlNode
             record = doc.GetElement(targInfo.ElementUID)
             If Not (record Is Nothing) Then
                 Dim itemUID As String
@@ -197,7 +197,7 @@ Public Class ShoppingCart
             tbl1.Rows(0).Cells(0).Text = defMsg
         Else
             '-- build the header
-            rowInd = tbl1.Rows.Add(New TableRow())
+            tbl1.Rows.Add(New TableRow()) : rowInd = tbl1.Rows.Count - 1
             With tbl1.Rows(rowInd)
                 .CssClass = "shoppingCartHeader"
             End With
@@ -238,7 +238,7 @@ Public Class ShoppingCart
             Dim itm As dalleRix.CartItem
             Dim txtLnk As HyperLink
             For i As Integer = 0 To (Items.Count - 1)
-                rowInd = tbl1.Rows.Add(New TableRow())
+                tbl1.Rows.Add(New TableRow()) : rowInd = tbl1.Rows.Count - 1
                 With tbl1.Rows(rowInd)
                     For iCell As Integer = 0 To COLUMN_NUMBER - 1
                         Dim c As TableCell
@@ -313,7 +313,7 @@ Public Class ShoppingCart
                 tbl1.Rows(rowInd).Cells(5).Controls.Add(btn)
                 tbl1.Rows(rowInd).Cells(5).HorizontalAlign = HorizontalAlign.Center
             Next
-            rowInd = tbl1.Rows.Add(New TableRow())
+            tbl1.Rows.Add(New TableRow()) : rowInd = tbl1.Rows.Count - 1
             Dim c1 As TableCell
             For iCell As Integer = 0 To COLUMN_NUMBER - 1
                 c1 = New TableCell()
@@ -329,7 +329,7 @@ Public Class ShoppingCart
             tbl1.Rows(rowInd).Cells(2).HorizontalAlign = HorizontalAlign.Right
             tbl1.Rows(rowInd).Cells(2).Controls.Add(txtlbl)
 
-            rowInd = tbl1.Rows.Add(New TableRow())
+            tbl1.Rows.Add(New TableRow()) : rowInd = tbl1.Rows.Count - 1
             For iCell As Integer = 0 To COLUMN_NUMBER - 1
                 c1 = New TableCell()
                 c1.Text = "&nbsp;"

@@ -157,7 +157,7 @@ Public Class BasePanel
             Dim sessKey As String = VISIBLE_KEY & Me.ID
             ' With no stored value, the panel is visible unless it is minimized on startup or
             ' autohide.
-            If Page.Session(sessKey) Is Nothing OrElse Page.Session(sessKey) = String.Empty Then
+            If Page.Session(sessKey) Is Nothing OrElse CStr(Page.Session(sessKey)) = String.Empty Then
                 Return Not (_isMinimizedOnStartup Or _isAutohide)
             Else
                 Return CBool(Page.Session(sessKey))
@@ -268,7 +268,7 @@ Public Class BasePanel
         End If
 
         ' Returns 0 without a title bar and 1 with one; Render relies on this row order.
-        Dim i As Integer = Me.Rows.Add(New TableRow)
+        Me.Rows.Add(New TableRow) : Dim i As Integer = Me.Rows.Count - 1
         _clientCell = New TableCell
         _clientCell.Width = Unit.Percentage(100)
         ' same as table

@@ -134,11 +134,11 @@ Public Class Data2Render
         Me.TemplateFile = tmplFile
     End Sub
 
-    Public Sub Add(ByVal xdoc As Xml.XmlDocument)
+    Public Sub Add(ByVal xdoc As System.Xml.XmlDocument)
         List.Add(xdoc)
     End Sub
 
-    Public Function Item(ByVal idx As Integer) As Xml.XmlDocument
-        Return CType(List(idx), xml.XmlDocument)
+    Public Function Item(ByVal idx As Integer) As System.Xml.XmlDocument
+        Return CType(List(idx), System.Xml.XmlDocument)
     End Function
 End Class

@@ -49,29 +49,29 @@ Public Class MasterFrame
     ''' When this cache entry is removed, OnRemoveCallback clears _store, so the next Store
     ''' access builds a new Store from the reloaded document.
     ''' </summary>
-    Private ReadOnly Property StoreXDoc() As Xml.XmlDocument
+    Private ReadOnly Property StoreXDoc() As System.Xml.XmlDocument
         Get
             Dim fn As String = Me.MapPath(StoreFile)
             If me.Page.Cache.Item("_storeCfg.xml") Is Nothing Then
-                Dim xdoc As New Xml.XmlDocument
+                Dim xdoc As New System.Xml.XmlDocument
                 xdoc.Load(fn)
                 ' TimeSpan.Zero turns off sliding expiration, so only the absolute
                 ' CACHING_TIME limit applies.
                 me.Page.Cache.Insert("_storeCfg.xml", xdoc, New CacheDependency(fn), DateTime.Now.AddMinutes(CACHING_TIME), TimeSpan.Zero, CacheItemPriority.Normal, AddressOf OnRemoveCallback)
             End If
-            Return DirectCast(Me.Page.Cache.Item("_storeCfg.xml"), Xml.XmlDocument)
+            Return DirectCast(Me.Page.Cache.Item("_storeCfg.xml"), System.Xml.XmlDocument)
         End Get
     End Property
 
-    Public ReadOnly Property SearchIdx() As Xml.XmlDocument
+    Public ReadOnly Property SearchIdx() As System.Xml.XmlDocument
         Get
             Dim fn As String = Me.MapPath(SearchIdxFile)
             If Me.Page.Cache.Item("_searchIdx.xml") Is Nothing Then
-                Dim xdoc As New Xml.XmlDocument
+                Dim xdoc As New System.Xml.XmlDocument
                 xdoc.Load(fn)
                 Me.Page.Cache.Insert("_searchIdx.xml", xdoc, New CacheDependency(fn), DateTime.Now.AddMinutes(CACHING_TIME), TimeSpan.Zero)
             End If
-            Return DirectCast(Me.Page.Cache.Item("_searchIdx.xml"), Xml.XmlDocument)
+            Return DirectCast(Me.Page.Cache.Item("_searchIdx.xml"), System.Xml.XmlDocument)
         End Get
     End Property
 
@@ -276,14 +276,14 @@ Public Class MasterFrame
         If Me.Panels.Count > 0 Then Exit Sub
 
         Dim curBk As Book = Me.CurrentBook
-        Dim pnlSetup As Xml.XmlNode = curBk.MyXMLNode.SelectSingleNode("panelSetup")
+        Dim pnlSetup As System.Xml.XmlNode = curBk.MyXMLNode.SelectSingleNode("panelSetup")
 
         If pnlSetup Is Nothing Then
             pnlSetup = Me.Store.XDoc.DocumentElement.SelectSingleNode("panelSetup")
             If pnlSetup Is Nothing Then Exit Sub
         End If
 
-        Dim xnPnlLayout As Xml.XmlNode = pnlSetup.SelectSingleNode("panelLayout")
+        Dim xnPnlLayout As System.Xml.XmlNode = pnlSetup.SelectSingleNode("panelLayout")
         Dim pnLayout As PanelLayout = Me.GetPanelLayout(xnPnlLayout)
 
         Dim itm As [Object]
@@ -292,7 +292,7 @@ Public Class MasterFrame
         Dim allInfo() As String
         Dim cTypePanel As System.Type
         Dim ro, co As Integer
-        Dim xn As Xml.XmlNode
+        Dim xn As System.Xml.XmlNode
         For Each xn In pnlSetup.SelectNodes("panels/panel")
             klName = xn.Attributes("type").Value
             ' The "type" attribute must name a BasePanel subclass that Type.GetType can
@@ -314,7 +314,7 @@ Public Class MasterFrame
     ''' With no panelLayout node, built-in defaults are used. Otherwise all nine attributes are
     ''' required, and any missing one throws NullReferenceException.
     ''' </summary>
-    Public Function GetPanelLayout(ByVal xn As Xml.XmlNode) As PanelLayout
+    Public Function GetPanelLayout(ByVal xn As System.Xml.XmlNode) As PanelLayout
         If xn Is Nothing Then
             Return New PanelLayout(2, 25, _
                 Drawing.Color.Black, Drawing.Color.White, _
@@ -352,7 +352,7 @@ Public Class MasterFrame
                 bCancelBubble = True
 
             Case "NAV_FORWARD", "NAV_BACKWARD"
-                Dim xnT As Xml.XmlNode
+                Dim xnT As System.Xml.XmlNode
                 If cmd = "NAV_BACKWARD" Then
                     xnT = Store.GetPrevTarget
                 Else
@@ -361,7 +361,7 @@ Public Class MasterFrame
 
                 If xnT IsNot Nothing Then
                     cmd = xnT.Attributes("cmdName").Value
-                    Dim xdoc As Xml.XmlNode = xnT.SelectSingleNode("doc")
+                    Dim xdoc As System.Xml.XmlNode = xnT.SelectSingleNode("doc")
                     If xdoc Is Nothing Then
                         target = xnT.Attributes("cmdTarget").Value
                         ' The nested call gets a literal False for the ByRef flag, so this

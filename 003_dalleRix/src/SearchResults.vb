@@ -64,7 +64,7 @@ Public Class SearchResults
 			For i = 0 To Results.Count - 1
 				' The row is added before the limit check. With more than MAX_ITEMS_TO_DISPLAY
 				' results, one empty row follows the last shown item.
-				nIndx = _tbl.Rows.Add(New TableRow)
+				_tbl.Rows.Add(New TableRow) : nIndx = _tbl.Rows.Count - 1
 				_tbl.Rows(nIndx).Cells.Add(New TableCell)
 				If i = MAX_ITEMS_TO_DISPLAY Then
 					Exit For
