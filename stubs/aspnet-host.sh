@@ -16,6 +16,10 @@ stop() {
   [ -f "$run/fastcgi.pid" ] && pkill -P "$(cat "$run/fastcgi.pid")" 2>/dev/null || true
   [ -f "$run/fastcgi.pid" ] && kill "$(cat "$run/fastcgi.pid")" 2>/dev/null || true
   rm -f "$run/nginx.pid" "$run/fastcgi.pid"
+  for _ in $(seq 1 50); do
+    (echo > "/dev/tcp/127.0.0.1/$fcgi") 2>/dev/null || (echo > "/dev/tcp/127.0.0.1/$port") 2>/dev/null || return 0
+    sleep 0.2
+  done
 }
 
 case $cmd in

@@ -360,10 +360,10 @@ Public MustInherit Class BaseElement
 
     Friend Overridable Sub LoadAttributes(ByVal xn As System.Xml.XmlNode)
         If TypeOf Me Is IObjectWithUID Then
-            CType(Me, IObjectWithUID).UID = xn.Attributes.Item(ATTRIBUTE_UID).Value
+            CType(Me, IObjectWithUID).UID = xn.Attributes(ATTRIBUTE_UID).Value
         End If
         If TypeOf Me Is IObjectWithName Then
-            CType(Me, IObjectWithName).Name = HttpUtility.HtmlDecode(xn.Attributes.Item(ATTRIBUTE_NAME).Value)
+            CType(Me, IObjectWithName).Name = HttpUtility.HtmlDecode(xn.Attributes(ATTRIBUTE_NAME).Value)
         End If
     End Sub
 

@@ -90,7 +90,7 @@ Public Class Book
         MyBase.LoadAttributes(xn)
         ' Both attributes are required. A missing one throws into CreateFromXmlNode, which logs it
         ' and marks the project dirty.
-        _templateFile = xn.Attributes.Item("templateFile").Value
-        _cssFile = xn.Attributes.Item("cssFile").Value
+        _templateFile = xn.Attributes("templateFile").Value
+        _cssFile = xn.Attributes("cssFile").Value
     End Sub
 End Class

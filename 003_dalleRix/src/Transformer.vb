@@ -174,9 +174,9 @@ Public Class StatusDisplay
         '*** help string attribute
         If MyManager.CurrentDoc Is Nothing Then
             Text2Display = String.Empty
-        Else
-            ' When a current document exists, its node must carry a helpText attribute. The value
-            ' is stored HTML-encoded and decoded here.
+        ElseIf Text2Display = String.Empty Then
+            ' Unless UPDATE_STATUS set a text, the current document's node must carry a helpText
+            ' attribute. The value is stored HTML-encoded and decoded here.
             Text2Display = HttpUtility.HtmlDecode(MyManager.CurrentDoc.MyXMLNode.Attributes("helpText").Value)
         End If
 

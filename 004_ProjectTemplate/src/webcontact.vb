@@ -131,7 +131,7 @@ Partial Public Class webcontact
             cCompany As String = txtCompany.Text.Trim.ToUpper, _
             cEmail As String = txtEmail.Text.Trim.ToUpper, _
             cComments As String = txtComments.Text.Trim.ToUpper, _
-             eMessage As String, cEmail2 As String, cPhone As String
+             eMessage As String, cEmail2 As String, cPhone As String = txtPhone.Text.Trim.ToUpper
 
         Dim oMailer As Mailer.SMTPMailer
 
