@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # STAND-IN HOST for IIS: serves ASP.NET Web Forms sites on this machine with nginx (Debian
 # nginx-light) in front of mono-fastcgi-server4, with MONO_IOMAP=all and stubs/vbnc on PATH.
-#   aspnet-host.sh start PORT VPATH:FOLDER [VPATH:FOLDER ...]   e.g. start 8080 /:/srv/mysite
+#   aspnet-host.sh start PORT VPATH:FOLDER[:DEFAULT_PAGE] ...   e.g. start 8080 /:/srv/mysite
 #   aspnet-host.sh stop PORT
 # It listens on 127.0.0.1:PORT; FastCGI runs on 127.0.0.1:PORT+20000. Logs are in $RUN_DIR.
 set -eu
@@ -29,13 +29,15 @@ start)
   mkdir -p "$run"
   apps="" locations=""
   for a in "$@"; do
-    vpath=${a%%:*} dir=$(cd "${a#*:}" && pwd)
+    vpath=${a%%:*} dir=${a#*:} doc=default.aspx
+    [[ $dir == *:* ]] && doc=${dir##*:} dir=${dir%:*}
+    dir=$(cd "$dir" && pwd)
     apps="$apps${apps:+,}$vpath:$dir"
     loc=${vpath%/}/
     locations="$locations
     location $loc {
       alias $dir/;
-      index default.aspx;
+      index $doc;
       rewrite ^(.*)/mpsys/(.*)\$ \$1/mpSys/\$2;
       fastcgi_pass 127.0.0.1:$fcgi;
       include /etc/nginx/fastcgi_params;

@@ -153,7 +153,7 @@ Public MustInherit Class BaseElement
                 ' number of times.
                 _copyBuffer = Me
                 DoBeforeDelete(Me)
-                TreeView.Nodes.Remove(Me)
+                Remove()
             Case BaseElement.ITEM_PASTE
                 bn = CType(_copyBuffer.Clone, BaseElement)
                 AddNode(bn)
@@ -186,7 +186,7 @@ Public MustInherit Class BaseElement
     Public Overridable Sub DeleteFromTree()
         ' Notifications run before removal, while the node still has its parent.
         DoBeforeDelete(Me)
-        TreeView.Nodes.Remove(Me)
+        Remove()
         MyStore.MyProject.IsDirty = True
     End Sub
 

@@ -72,7 +72,7 @@ Public Class MRUFileManager
       While e.MoveNext
         item = CType(e.Current, String)
         If item <> pth Then
-          a.Add(item)
+          a.Insert(0, item)
         End If
       End While
       MyBase.Clear() 'clear Stack

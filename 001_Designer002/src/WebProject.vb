@@ -225,7 +225,8 @@ Public Class WebProject
     Dim fldr As String
     fldr = String.Format("http://{0}/{1}", _serverName, _projectName)
 
-    Process.Start(fldr)
+    ' Mono's shell execute does not reach the desktop's URL opener, so it is called by name.
+    Process.Start("xdg-open", fldr)
   End Sub
 
   Public Function Validate() As Boolean
@@ -515,7 +516,8 @@ Public Class WebProject
     Dim height As Integer
 
     Try
-      img = Image.FromFile(sAbsImageFile)
+      ' Image.FromFile takes no backslash paths under Mono, whatever MONO_IOMAP says.
+      img = Image.FromFile(sAbsImageFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
       bmp = New Bitmap(ICON_WIDTH, ICON_HEIGHT)
       grp = Graphics.FromImage(bmp)
       width = img.Width

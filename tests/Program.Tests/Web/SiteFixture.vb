@@ -18,7 +18,7 @@ Public Class SiteFixture
 
     Public Shared ReadOnly Property RepoRoot() As String
         Get
-            Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."))
+            Return Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(SiteFixture).Assembly.Location), "../../../.."))
         End Get
     End Property
 
