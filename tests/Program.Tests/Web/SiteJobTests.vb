@@ -45,7 +45,11 @@ Public Class SiteJobTests
         Assert.Contains("We are a small company", _c.Panel("13"))
         _c.PostBack("NAV_FORWARD", "", "")
         Assert.Contains("txtQuote", _c.Panel("13"))
+        _c.PostBack("NAV_FORWARD", "", "")
+        Assert.Contains("txtQuote", _c.Panel("13"))
         _c.PostBack("NAV", "dc(1)", "")
+        _c.PostBack("NAV_BACKWARD", "", "")
+        Assert.Contains("<h2>Welcome</h2>", _c.Panel("13"))
         _c.PostBack("NAV_FORWARD", "", "")
         Assert.EndsWith("/products.aspx", _c.Url.AbsolutePath)
         Assert.Contains("Desk lamp", _c.Panel("13"))
@@ -252,12 +256,12 @@ Public Class SiteJobTests
         Dim cfg As String = Path.Combine(_site.Folder, "mpSys/_storeCfg.xml")
         Dim original As String = File.ReadAllText(cfg)
         Try
-            File.WriteAllText(cfg, original.Replace("Your Company", "Changed Inc").Replace("./mpSys/templates/news.xslt", "./mpSys/templates/missing.xslt"))
+            File.WriteAllText(cfg, original.Replace("Your Company", "Changed Inc").Replace("./mpSys/templates/news.xslt", "./mpSys/templates/missing.xslt").Replace("noLink=""false""", "noLink=""true"""))
             For i As Integer = 1 To 20
-                If _c.Get("default.aspx").Contains("Changed Inc Powered by") Then Exit For
+                If _c.Get("default.aspx").Contains("Changed Inc<A HREF=") Then Exit For
                 Threading.Thread.Sleep(250)
             Next
-            Assert.Contains("Changed Inc Powered by", _c.Html)
+            Assert.Contains("Changed Inc<A HREF=""http://www.sitebuilder.example/product.aspx""><IMG SRC=""mpSys/images/pxl.gif"" BORDER=""0""></A>", _c.Html)
             Assert.Matches("<P style=""color:red;"">Exception: .*missing\.xslt", _c.Panel("15"))
             Assert.Contains("Start here", _c.Panel("19"))
         Finally
