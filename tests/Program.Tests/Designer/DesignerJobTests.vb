@@ -8,14 +8,7 @@ Imports Designer_0_02
 ''' </summary>
 <Collection("designer")>
 Public Class DesignerJobTests
-    Implements IDisposable
-
-    Private ReadOnly _frm As Form_Main = StartDesigner()
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _frm.Close()
-        _frm.Dispose()
-    End Sub
+    Inherits DesignerWindow
 
     Private Function Toc(ByVal prj As WebProject) As TOCItemsCollection
         Return Find(Of TOCItemsCollection)(prj.MyStore)

@@ -7,14 +7,7 @@ Imports Designer_0_02
 ''' </summary>
 <Collection("designer")>
 Public Class DesignerRuleTests
-    Implements IDisposable
-
-    Private ReadOnly _frm As Form_Main = StartDesigner()
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _frm.Close()
-        _frm.Dispose()
-    End Sub
+    Inherits DesignerWindow
 
     <Fact>
     Public Sub AcceptListsLimitChildrenAndValidateNamesTheMissingType()

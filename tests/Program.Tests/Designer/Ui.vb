@@ -118,3 +118,15 @@ Friend Module Ui
     End Function
 
 End Module
+
+''' <summary>A test with its own shown main window, closed after it.</summary>
+Public MustInherit Class DesignerWindow
+    Implements IDisposable
+
+    Protected ReadOnly _frm As Form_Main = StartDesigner()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _frm.Close()
+        _frm.Dispose()
+    End Sub
+End Class
