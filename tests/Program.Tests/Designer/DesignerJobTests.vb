@@ -127,7 +127,11 @@ Public Class DesignerJobTests
         Assert.Equal("9:4", loc)
 
         Dim item As TOCItem = Find(Of TOCItem)(prj.MyStore)
-        item.DefaultImage = "./mpSys/images/lamp.gif"
+        ' The picker is Mono's file dialog: the file name is typed into it, as a user does.
+        Process.Start(New ProcessStartInfo("sh", "-c ""w=$(timeout 30 xdotool search --sync --name 'Image File Selector' | head -n 1); sleep 1; " &
+                                           "xdotool windowfocus --sync $w type --delay 20 mpSys/images/lamp.gif; xdotool key Return""") With {.UseShellExecute = False})
+        item.DefaultImage = CStr(New UITE_ProjectImageFile().EditValue(New EditContext(item), New EditContext(item), item.DefaultImage))
+        Assert.Equal("./mpSys/images/lamp.gif", item.DefaultImage)
         Assert.Equal(_frm.frmStore.ImageList1.Images.Count - 1, item.ImageIndex)
         Assert.True(item.ImageIndex > 16)
 
