@@ -58,7 +58,8 @@ Public Class DesignerJobTests
         File.WriteAllText(prj.PathToStoreFile, File.ReadAllText(prj.PathToStoreFile).Replace(" helpText=""Who we are.""", ""))
         Dim frm As Form_Main = StartDesigner()
         Assert.Equal(prj.PathToProjectFile, frm.mnuRecent.MenuItems(0).Text)
-        Click(frm.mnuRecent, older.PathToProjectFile)
+        TypeInto("Open Project", older.PathToProjectFolder & "/d3a.mpcfg")
+        Click(frm.Menu, "File", "Open Project...")
         Assert.Equal("d3a", frm.Project.ProjectName)
         Assert.DoesNotContain("WARNING", frm.txtLog.Text)
         Click(frm.mnuRecent, prj.PathToProjectFile)
@@ -127,9 +128,7 @@ Public Class DesignerJobTests
         Assert.Equal("9:4", loc)
 
         Dim item As TOCItem = Find(Of TOCItem)(prj.MyStore)
-        ' The picker is Mono's file dialog: the file name is typed into it, as a user does.
-        Process.Start(New ProcessStartInfo("sh", "-c ""w=$(timeout 30 xdotool search --sync --name 'Image File Selector' | head -n 1); sleep 1; " &
-                                           "xdotool windowfocus --sync $w type --delay 20 mpSys/images/lamp.gif; xdotool key Return""") With {.UseShellExecute = False})
+        TypeInto("Image File Selector", "mpSys/images/lamp.gif")
         item.DefaultImage = CStr(New UITE_ProjectImageFile().EditValue(New EditContext(item), New EditContext(item), item.DefaultImage))
         Assert.Equal("./mpSys/images/lamp.gif", item.DefaultImage)
         Assert.Equal(_frm.frmStore.ImageList1.Images.Count - 1, item.ImageIndex)

@@ -98,6 +98,15 @@ Friend Module Ui
         Return msg
     End Function
 
+    ''' <summary>
+    ''' Types a file name and Enter into the file dialog with this title once it opens: Mono's file
+    ''' dialogs are driven from the keyboard with xdotool, as a user types.
+    ''' </summary>
+    Public Sub TypeInto(ByVal title As String, ByVal text As String)
+        Process.Start(New ProcessStartInfo("sh", String.Format("-c ""w=$(timeout 30 xdotool search --sync --name '{0}' | head -n 1); sleep 1; " &
+                                           "xdotool windowfocus --sync $w type --delay 20 '{1}'; xdotool key Return""", title, text)) With {.UseShellExecute = False})
+    End Sub
+
     Public Sub ClickButton(ByVal parent As Control, ByVal text As String)
         For Each c As Control In parent.Controls
             If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = text Then
