@@ -133,6 +133,10 @@ Public Class SiteJobTests
         _c.PostBack("SHOW_PANEL", "pnl_tbl_12", "")
         Assert.NotNull(_c.Panel("12"))
         Assert.False(_c.Has("SHOW_PANEL", "pnl_tbl_12", ""))
+        _c.PostBack("SEARCH_CLICK", "", "", "search_txtsearch1", "lamp", "search_cbosearch1", "(All)")
+        Assert.NotNull(_c.Panel("17"))
+        _c.PostBack("UPDATE_STATUS", "", "")
+        Assert.Null(_c.Panel("17"))
     End Sub
 
     <Fact>
