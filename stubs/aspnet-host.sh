@@ -3,7 +3,8 @@
 # nginx-light) in front of mono-fastcgi-server4, with MONO_IOMAP=all and stubs/vbnc on PATH.
 #   aspnet-host.sh start PORT VPATH:FOLDER[:DEFAULT_PAGE] ...   e.g. start 8080 /:/srv/mysite
 #   aspnet-host.sh stop PORT
-# It listens on 127.0.0.1:PORT; FastCGI runs on 127.0.0.1:PORT+20000. Logs are in $RUN_DIR.
+# It listens on 127.0.0.1:PORT; FastCGI runs on 127.0.0.1:PORT+20000. Its config and logs are
+# in ${ASPNET_HOST_DIR:-/tmp/aspnet-host}/PORT.
 set -eu
 here=$(cd "$(dirname "$0")" && pwd)
 cmd=$1 port=$2
