@@ -201,8 +201,9 @@ Public Class TOCItem
     End Property
 
     ''' <summary>
-    ''' The cloned target is rebuilt from the clone's first Doc child, so it follows that
-    ''' child's UID rather than the source item's target.
+    ''' The cloned command is rebuilt from the clone's first Doc child, as AddNode sets it, so it
+    ''' follows that child's UID rather than the source item's target, and a cut item (whose
+    ''' command its Doc cleared) is pasted whole.
     ''' </summary>
     Public Overrides Function Clone() As Object
         Dim oResult As Object
@@ -211,6 +212,7 @@ Public Class TOCItem
             'find the document if any - update the command target
             For Each bn As TreeNode In .Nodes
                 If TypeOf bn Is Doc Then
+                    .CommandName = "NAV"
                     .CommandTarget = String.Format("dc({0})", CType(bn, Doc).UID)
                     Exit For
                 End If

@@ -69,7 +69,10 @@ Public Class Form_Main
   End Sub
 
   Friend Sub NewProject(ByVal name As String, ByVal folder As String, ByVal server As String, ByVal siteNo As String, ByVal defaultPage As String)
-    _project = New WebProject(name, folder, server, siteNo, defaultPage, Me)
+    Dim prj As New WebProject(name, folder, server, siteNo, defaultPage, Me)
+    ' A project the user cancelled has no store; the open one stays.
+    If prj.MyStore Is Nothing Then Exit Sub
+    _project = prj
     ShowProject()
   End Sub
 

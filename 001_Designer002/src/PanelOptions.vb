@@ -9,7 +9,7 @@ Public Class PanelOptionsCollection
   ''' <summary>
   ''' An index outside the list throws ArgumentOutOfRangeException from CollectionBase.
   ''' </summary>
-  Public Default Property Items(ByVal idx As Integer) As PanelOption
+  Public Default Property Item(ByVal idx As Integer) As PanelOption
     Get
       Return CType(List(idx), PanelOption)
     End Get

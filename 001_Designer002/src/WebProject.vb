@@ -169,14 +169,15 @@ Public Class WebProject
   End Function
 
   Public Function ConvertPath2Absoulte(ByVal pth As String) As String
-    ' Reverses the relative form: ./img/a.gif becomes <folder>\img\a.gif. An empty result
-    ' returns empty instead of the bare folder.
+    ' Reverses the relative form: ./img/a.gif becomes <folder>/img/a.gif, with this system's
+    ' separator, so that other programs find the file too. An empty result returns empty instead
+    ' of the bare folder.
     pth = pth.Replace("./", "")
-    pth = pth.Replace("/", "\")
+    pth = pth.Replace("/"c, IO.Path.DirectorySeparatorChar)
     If pth = String.Empty Then
       Return String.Empty
     End If
-    Return PathToProjectFolder & "\" & pth
+    Return PathToProjectFolder & IO.Path.DirectorySeparatorChar & pth
   End Function
 
   Public Sub New(ByVal wpName As String, ByVal pth2ProjectFolder As String, ByVal srvName As String, ByVal wsNo As String, ByVal defASPXFile As String, ByVal prntForm As Form_Main)
@@ -187,7 +188,7 @@ Public Class WebProject
     _webSiteNo = wsNo
     _defaultASPXFile = defASPXFile
     'Create Folder
-    PrepareProjectFolder()
+    If Not PrepareProjectFolder() Then Exit Sub
     ' The store is loaded from the template's config, not from the copied project file. The
     ' project starts dirty so that it gets saved.
     _myStore = CreateStoreObject(PathToProjectTemplateFolder & "\" & "mpSys" & "\" & "_storeCfg.xml")
@@ -437,17 +438,18 @@ Public Class WebProject
     Return s
   End Function
 
-  Private Sub PrepareProjectFolder()
+  Private Function PrepareProjectFolder() As Boolean
     If IO.Directory.Exists(PathToProjectFolder) Then
       If MsgBox("Directory already exists. Click Yes to overwrite, No to cancel", MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then
         ParentForm.UpdateLog("Project cancelled -- directory already exists")
         'User canceled creating project
-        Exit Sub
+        Return False
       End If
     End If
     SharedLib.UtilityFunctions.CreateAndCopyDirectory(WebProject.PathToProjectTemplateFolder, PathToProjectFolder)
     CreateVDir()
-  End Sub
+    Return True
+  End Function
 
   Private Function CreateVDir() As Boolean
     Dim mgr As New IISVDirManager(_serverName, _webSiteNo)
@@ -516,8 +518,7 @@ Public Class WebProject
     Dim height As Integer
 
     Try
-      ' Image.FromFile takes no backslash paths under Mono, whatever MONO_IOMAP says.
-      img = Image.FromFile(sAbsImageFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
+      img = Image.FromFile(sAbsImageFile)
       bmp = New Bitmap(ICON_WIDTH, ICON_HEIGHT)
       grp = Graphics.FromImage(bmp)
       width = img.Width

@@ -47,6 +47,16 @@ Public Class DesignerJobTests
         Assert.Same(prj.MyStore, _frm.frmStore.TreeView1.Nodes(0))
         Assert.Equal("Home", Find(Of Book)(prj.MyStore).Text)
         Assert.True(_frm.mnuSave.Enabled)
+
+        Dim css As String = Path.Combine(prj.PathToProjectFolder, "mpSys/site.css")
+        File.WriteAllText(css, "edited")
+        Assert.Contains("Directory already exists", MessageOf(Sub() NewProject(_frm, "d2"), "No"))
+        Assert.Same(prj, _frm.Project)
+        Assert.Equal("edited", File.ReadAllText(css))
+        Assert.Contains("Project cancelled -- directory already exists", _frm.txtLog.Text)
+        MessageOf(Sub() NewProject(_frm, "d2"), "Yes")
+        Assert.NotSame(prj, _frm.Project)
+        Assert.NotEqual("edited", File.ReadAllText(css))
     End Sub
 
     <Fact>
@@ -98,6 +108,14 @@ Public Class DesignerJobTests
         ContextClick(_frm, pasted, "Move Down")
         Assert.Same(pasted, toc.LastNode)
 
+        ContextClick(_frm, Find(Of TOCItem)(toc, "About us"), "Cut")
+        ContextClick(_frm, toc, "Paste")
+        Dim moved As TOCItem = CType(toc.LastNode, TOCItem)
+        Assert.Equal("About us", moved.Text)
+        Assert.Equal("NAV", moved.CommandName)
+        Assert.Equal("dc(" & CType(moved.Nodes(0), Doc).UID & ")", moved.CommandTarget)
+        Assert.Null(MessageOf(Sub() moved.Validate(), "OK"))
+
         Dim welcome As TOCItem = Find(Of TOCItem)(toc, "Welcome")
         Dim vp As String = Path.Combine(prj.PathToProjectFolder, "welcome.aspx")
         Assert.True(File.Exists(vp))
@@ -138,8 +156,19 @@ Public Class DesignerJobTests
         Dim editor As New UITE_CollectionEditor(GetType(SharedLib.SearchSetupCollection))
         Assert.Equal(1, Answer("ConcreteCollectionForm", Sub(f) ClickButton(f, "OK"), Sub() editor.EditValue(New EditContext(st), New EditContext(st), st.SearchSetup)))
         Assert.True(prj.IsDirty)
+        editor = New UITE_CollectionEditor(GetType(PanelOptionsCollection))
+        Dim added As Object = Nothing
+        Assert.Equal(1, Answer("ConcreteCollectionForm", Sub(f)
+                                                            ClickButton(f, "Add")
+                                                            added = f.Controls.OfType(Of PropertyGrid).First().SelectedObject
+                                                            ClickButton(f, "OK")
+                                                        End Sub, Sub() editor.EditValue(New EditContext(pnl), New EditContext(pnl), pnl.Options)))
+        Dim opt As PanelOption = Assert.IsType(Of PanelOption)(added)
+        opt.Name = "note"
+        opt.Value = "new"
 
         Click(_frm.Menu, "File", "Save")
+        Assert.Contains("<option name=""note"" value=""new"" />", File.ReadAllText(prj.PathToStoreFile))
         Assert.False(_frm.mnuSave.Enabled)
         _frm.frmStore.TreeView1.SelectedNode = pnl
         Dim raise As Reflection.MethodInfo = GetType(PropertyGrid).GetMethod("OnPropertyValueChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
@@ -214,11 +243,12 @@ Public Class DesignerJobTests
         Dim doc As Doc = Find(Of Doc)(Find(Of TOCItem)(prj.MyStore, "Products"))
         Assert.Contains("Edit Item Template", MenuTexts(_frm, doc))
         ContextClick(_frm, doc, "Edit XML Source")
-        Dim src As String = prj.ConvertPath2Absoulte(doc.SourceFile).Replace("\", "/")
+        Dim src As String = prj.PathToProjectFolder & "/content/products.xml"
+        Assert.True(File.Exists(src))
         Dim found As Boolean
         For i As Integer = 1 To 50
             Dim pg As Process = Process.Start(New ProcessStartInfo("pgrep", "-af xedit") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            found = pg.StandardOutput.ReadToEnd().Replace("\", "/").Contains(src)
+            found = pg.StandardOutput.ReadToEnd().Contains(src)
             If found Then Exit For
             Threading.Thread.Sleep(200)
         Next
