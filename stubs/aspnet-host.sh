@@ -4,7 +4,8 @@
 #   aspnet-host.sh start PORT VPATH:FOLDER[:DEFAULT_PAGE] ...   e.g. start 8080 /:/srv/mysite
 #   aspnet-host.sh stop PORT
 # It listens on 127.0.0.1:PORT; FastCGI runs on 127.0.0.1:PORT+20000. Its config and logs are
-# in ${ASPNET_HOST_DIR:-/tmp/aspnet-host}/PORT.
+# in ${ASPNET_HOST_DIR:-/tmp/aspnet-host}/PORT. As IIS does, pages go out as charset=utf-8 and the
+# requested host is the server name.
 set -eu
 here=$(cd "$(dirname "$0")" && pwd)
 cmd=$1 port=$2
@@ -44,6 +45,7 @@ start)
       include /etc/nginx/fastcgi_params;
       fastcgi_param SCRIPT_FILENAME \$request_filename;
       fastcgi_param PATH_INFO \"\";
+      fastcgi_param SERVER_NAME \$host;
     }"
   done
   cat > "$run/nginx.conf" <<CONF
@@ -60,7 +62,8 @@ http {
   scgi_temp_path $run/tmp-scgi;
   server {
     listen 127.0.0.1:$port;
-    server_name _;$locations
+    server_name _;
+    charset utf-8;$locations
   }
 }
 CONF

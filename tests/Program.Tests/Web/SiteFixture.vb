@@ -102,6 +102,7 @@ Public Class SiteClient
     Private ReadOnly _http As HttpClient
     Public Html As String
     Public Url As Uri
+    Public Charset As String
 
     Public Sub New()
         Dim handler As New HttpClientHandler With {.CookieContainer = New CookieContainer, .AllowAutoRedirect = True}
@@ -148,6 +149,7 @@ Public Class SiteClient
     Private Function Take(ByVal r As HttpResponseMessage) As String
         Html = r.Content.ReadAsStringAsync().Result
         Url = r.RequestMessage.RequestUri
+        Charset = r.Content.Headers.ContentType.CharSet
         Return Html
     End Function
 End Class

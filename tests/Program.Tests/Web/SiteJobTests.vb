@@ -22,9 +22,12 @@ Public Class SiteJobTests
             Assert.NotNull(_c.Panel(uid))
         Next
         Assert.Matches("_grid_tbl_1.*pnl_tbl_12.*pnl_tbl_13.*pnl_tbl_15.*_grid_tbl_3.*pnl_tbl_18", _c.Html.Replace(vbLf, " "))
-        Assert.Contains("Your Company Powered by <A href=", _c.Html)
+        Assert.Contains("© Your Company Powered by <A href=", _c.Html)
+        Assert.Equal("utf-8", _c.Charset)
         _c.PostBack("NAV", "dc(1)", "")
         Assert.DoesNotContain("Powered by", _c.Html)
+        _c.Get("welcome.aspx")
+        Assert.Equal("utf-8", _c.Charset)
     End Sub
 
     <Fact>
@@ -133,6 +136,11 @@ Public Class SiteJobTests
         _c.PostBack("SHOW_PANEL", "pnl_tbl_12", "")
         Assert.NotNull(_c.Panel("12"))
         Assert.False(_c.Has("SHOW_PANEL", "pnl_tbl_12", ""))
+        _c.PostBack("HIDE_PANEL", "pnl_tbl_13", "")
+        Assert.Null(_c.Panel("13"))
+        Assert.True(_c.Has("SHOW_PANEL", "pnl_tbl_13", ""))
+        _c.PostBack("SHOW_PANEL", "pnl_tbl_13", "")
+        Assert.Contains("This site is built from the project template", _c.Panel("13"))
         _c.PostBack("SEARCH_CLICK", "", "", "search_txtsearch1", "lamp", "search_cbosearch1", "(All)")
         Assert.NotNull(_c.Panel("17"))
         _c.PostBack("UPDATE_STATUS", "", "")
@@ -247,6 +255,7 @@ Public Class SiteJobTests
         Dim mail As String = _site.WaitForMail("/old-page.aspx</B>")
         Assert.NotNull(mail)
         Assert.Contains("To: <support@localhost>", mail)
+        Assert.Contains("http://127.0.0.1:" & SiteFixture.PORT & "/default.aspx?aspxerrorpath=", mail)
         _c.Get("default.aspx?aspxerrorpath=/x" & Designer_Ver())
         Assert.DoesNotContain("A minor error", _c.Html)
     End Sub
