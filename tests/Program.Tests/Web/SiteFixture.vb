@@ -25,6 +25,10 @@ Public Class SiteFixture
     Public Sub New()
         Environment.SetEnvironmentVariable("IIS_METABASE", Folder & ".metabase.xml")
         Dim prj As New Designer_0_02.WebProject("shop", Folder, "localhost", "1", "default.aspx", New Designer_0_02.Form_Main)
+        ' Letters outside ASCII in a doc title and a list item's name, which go into virtual pages.
+        Find(Of Designer_0_02.Doc)(prj.MyStore, "welcome").Title = "Café Über"
+        Dim products As String = Path.Combine(Folder, "content/products.xml")
+        File.WriteAllText(products, File.ReadAllText(products).Replace("""Cables""", """Câbles"""))
         Assert.True(prj.Save())
         StartSmtp()
         Run("stubs/aspnet-host.sh", "start " & PORT & " /:" & Folder)

@@ -244,8 +244,11 @@ Public Class SiteJobTests
         _c.Get("desk-lamp.aspx")
         Assert.Contains("<h3>Desk lamp</h3>", _c.Panel("13"))
         Assert.Contains("<TITLE>Desk lamp</TITLE>", _c.Html)
-        _c.Get("cables.aspx")
-        Assert.Contains("<h3>Cables</h3>", _c.Panel("13"))
+        _c.Get("câbles.aspx")
+        Assert.Contains("<h3>Câbles</h3>", _c.Panel("13"))
+        Assert.Contains("<TITLE>Câbles</TITLE>", _c.Html)
+        _c.Get("welcome.aspx")
+        Assert.Contains("<TITLE>Café Über</TITLE>", _c.Html)
     End Sub
 
     <Fact>
