@@ -155,9 +155,10 @@ Public MustInherit Class BaseElement
                 DoBeforeDelete(Me)
                 Remove()
             Case BaseElement.ITEM_PASTE
+                ' With nothing copied or cut yet, there is nothing to paste.
+                If _copyBuffer Is Nothing Then Exit Select
                 bn = CType(_copyBuffer.Clone, BaseElement)
-                AddNode(bn)
-                TreeView.SelectedNode = bn
+                If AddNode(bn) Then TreeView.SelectedNode = bn
             Case BaseElement.ITEM_DELETE
                 ' Confirmation is asked only when the node has children.
                 If ChildrenCount = 0 OrElse _
@@ -174,7 +175,7 @@ Public MustInherit Class BaseElement
                 If TypeOf mi.Parent Is MenuItem Then
                     If CType(mi.Parent, MenuItem).Text = BaseElement.ITEM_ADD Then
                         Dim bn2 As BaseElement = AddNode(Type.GetType(mi.Text))
-                        TreeView.SelectedNode = bn2
+                        If bn2 IsNot Nothing Then TreeView.SelectedNode = bn2
                     End If
                 End If
         End Select
@@ -247,7 +248,8 @@ Public MustInherit Class BaseElement
             ' The UID is assigned before the node goes into the tree.
             CType(bn, IObjectWithUID).UID = MyStore.MyProject.GetUID(CType(bn, IObjectWithUID))
         End If
-        AddNode(bn)
+        ' A rejected node stays out of the tree, and Nothing is returned.
+        If Not AddNode(bn) Then Return Nothing
 
         bn.OnAddedToTree()
         MyStore.MyProject.IsDirty = True

@@ -32,6 +32,7 @@ Public Class IISVDirManager
     _IISAdmin.CommitChanges()
 
     newVirtualDir.Close()
+    Return True
 
   End Function
 
@@ -56,6 +57,7 @@ Public Class IISVDirManager
     End If
     ' The parent deletes the child by its schema class and name.
     _IISAdmin.Invoke("Delete", New String() {de.SchemaClassName, vdName})
+    de.Close()
     _IISAdmin.CommitChanges()
     Return True
   End Function

@@ -59,6 +59,8 @@ Public Class MRUFileManager
     ' Removing first keeps the path unique and moves it to the top.
     RemoveFile(pth)
     MyBase.Push(pth)
+    ' Beyond MAX_ITEMS the oldest path, at the bottom, is dropped.
+    If Count > MAX_ITEMS Then RemoveFile(CStr(ToArray()(Count - 1)))
   End Sub
 
   Public Sub RemoveFile(ByVal pth As String)

@@ -18,6 +18,7 @@ Public Class UITE_PanelLayout
     ' The same object is returned whatever the dialog result, so edits must change this instance.
     pnlDlg.MyPanelLayout = CType(value, PanelLayout)
     pnlDlg.ShowDialog()
+    pnlDlg.Dispose()
 
     Return value
 

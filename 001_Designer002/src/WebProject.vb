@@ -51,7 +51,7 @@ Public Class WebProject
       pth = IO.Path.GetDirectoryName(pth)
       ' Drops the bin folder so the path points at the application root. For example, C:\App\bin
       ' becomes C:\App.
-      pth = pth.Replace("\bin", "")
+      If pth.EndsWith("\bin") Then pth = pth.Substring(0, pth.Length - 4)
       pth = pth.TrimEnd(New Char() {"\"c})
       pth = pth.TrimEnd(New Char() {"/"c})
       Return pth
@@ -154,8 +154,8 @@ Public Class WebProject
     If IO.Path.IsPathRooted(pth) Then
       'convert to relative path
       Dim idx As Integer
-      idx = pth.ToLower.IndexOf(PathToProjectFolder.ToLower)
-      ' The match is case-insensitive and must start at position 0.
+      idx = pth.ToLower.IndexOf(PathToProjectFolder.ToLower & IO.Path.DirectorySeparatorChar)
+      ' The match, the folder and its separator, is case-insensitive and must start at position 0.
       If idx <> 0 Then
         MsgBox("Project files have to be located under the project folder " & PathToProjectFolder)
         Return String.Empty
@@ -355,38 +355,42 @@ Public Class WebProject
     Dim fs As New IO.FileStream(PathToProjectFolder & "\" & vp, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Read)
     Dim sw As New IO.StreamWriter(fs, System.Text.Encoding.GetEncoding("windows-1252"))
     Dim s As String = sr.ReadLine
-    While Not s Is Nothing
-      ' Spaces and case are ignored when matching the opening tag. Every line up to the one
-      ' containing "/HEAD" is dropped, and that closing line is replaced by the generated head
-      ' block.
-      If s.Replace(" ", "").ToUpper.IndexOf("<HEAD>") >= 0 Then
-        'encountered HEAD section, replace with custom head
-        'skip previous head section
-        While Not s Is Nothing AndAlso s.ToUpper.IndexOf("/HEAD") < 0
-          s = sr.ReadLine
-        End While
-        If s Is Nothing Then
-          MsgBox("Cannot clone, error in the heading structure of " & PathToDefaultASPX, MsgBoxStyle.Exclamation)
-          sw.Close()
-          fs.Close()
-          sr.Close()
-          Exit Sub
-        Else
-          ' For a list child the arguments are swapped. The parent doc supplies the meta data,
-          ' and the child supplies the title and the third part of the startup target.
-          If xne Is Nothing Then
-            s = InsertCustomHeader(xn, xne)
+    ' The files are closed whatever happens, so an error does not leave them open.
+    Try
+      While Not s Is Nothing
+        ' Spaces and case are ignored when matching the opening tag. Every line up to the one
+        ' containing "/HEAD" is dropped, and that closing line is replaced by the generated head
+        ' block.
+        If s.Replace(" ", "").ToUpper.IndexOf("<HEAD>") >= 0 Then
+          'encountered HEAD section, replace with custom head
+          'skip previous head section
+          While Not s Is Nothing AndAlso s.ToUpper.IndexOf("/HEAD") < 0
+            s = sr.ReadLine
+          End While
+          If s Is Nothing Then
+            MsgBox("Cannot clone, error in the heading structure of " & PathToDefaultASPX, MsgBoxStyle.Exclamation)
+            sw.Close()
+            fs.Close()
+            sr.Close()
+            Exit Sub
           Else
-            s = InsertCustomHeader(xne, xn)
+            ' For a list child the arguments are swapped. The parent doc supplies the meta data,
+            ' and the child supplies the title and the third part of the startup target.
+            If xne Is Nothing Then
+              s = InsertCustomHeader(xn, xne)
+            Else
+              s = InsertCustomHeader(xne, xn)
+            End If
           End If
         End If
-      End If
-      sw.WriteLine(s)
-      s = sr.ReadLine
-    End While
-    sw.Close()
-    fs.Close()
-    sr.Close()
+        sw.WriteLine(s)
+        s = sr.ReadLine
+      End While
+    Finally
+      sw.Close()
+      fs.Close()
+      sr.Close()
+    End Try
 
     'clone all ITEM_LIST_DOCUMENT items
     If xne Is Nothing AndAlso xn.Attributes("type").Value = "ITEM_LIST_DOCUMENT" Then
@@ -532,6 +536,7 @@ Public Class WebProject
         height = ICON_HEIGHT
       End If
       grp.DrawImage(img, 0, 0, width, height)
+      grp.Dispose()
       ParentForm.frmStore.ImageList1.Images.Add(CType(bmp, Image))
       img.Dispose()
     Catch ex As Exception

@@ -307,7 +307,6 @@ Public Class BasePanel
 
         If (strValue <> String.Empty) Then
             Me.BackColor = Drawing.Color.FromName(strValue)
-            Layout.BackgroundColor = Drawing.Color.FromName(strValue)
         End If
 
         strValue = GetAttributeSafe(xn, "name")
@@ -390,6 +389,8 @@ Public Class BasePanel
         Else
             Me.Layout = mgr.GetPanelLayout(xnLayout)
         End If
+        ' The panel's own backgroundColor, read above, goes into its layout, which Load applies.
+        If Not Me.BackColor.IsEmpty Then Layout.BackgroundColor = Me.BackColor
 
         ' Dragging uses the title bar, so a panel without one gets no title height and cannot be
         ' docked.

@@ -79,6 +79,8 @@ Public Class Book
             'Load Template File
             If objXN.Attributes("templateFile") IsNot Nothing Then
                 sDcTmplFile = _masterFrame.MapPath(objXN.Attributes("templateFile").Value)
+            Else
+                sDcTmplFile = Nothing
             End If
 
             Select Case iDcType

@@ -17,6 +17,8 @@ Imports System.Xml.Xsl
 Public Class Content
     Inherits BasePanel
 
+    Private _preloadedDoc As BaseDoc
+
     ''' <summary>
     ''' A control added on an earlier request has to be added again before postback events are
     ''' handled, or its events and state are lost. So Load re-adds it whenever PreloadControl is
@@ -33,20 +35,22 @@ Public Class Content
             Dim dc As BaseDoc = MyManager.CurrentDoc
             If dc.DocType = BaseDoc.ENUM_DOC_TYPE.WEB_CONTROL Then
                 ClientCell.Controls.Add(LoadUserControl(dc.SourceFile))
+                _preloadedDoc = dc
             End If
         End If
 
     End Sub
 
     ''' <summary>
-    ''' The first time a WEB_CONTROL document becomes current, its control is loaded here and
-    ''' PreloadControl is set, so later requests load it in Load instead. Moving to any other
-    ''' type clears the cell and resets the flag.
+    ''' When a WEB_CONTROL document becomes current, the first time or in place of another one that
+    ''' Load added, its control is loaded here and PreloadControl is set, so later requests load
+    ''' it in Load instead. Moving to any other type clears the cell and resets the flag.
     ''' </summary>
     Private Sub Content_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
         Dim dc As BaseDoc = MyManager.CurrentDoc
         If dc.DocType = BaseDoc.ENUM_DOC_TYPE.WEB_CONTROL Then
-            If Not MyManager.PreloadControl Then
+            If Not MyManager.PreloadControl OrElse dc IsNot _preloadedDoc Then
+                ClientCell.Controls.Clear()
                 Dim webObj As UserControl = LoadUserControl(dc.SourceFile)
                 ClientCell.Controls.Add(webObj)
                 MyManager.PreloadControl = True

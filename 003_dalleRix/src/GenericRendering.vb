@@ -56,6 +56,7 @@ Public Class GenericRendering
         Dim retStr As String = sr.ReadToEnd
         writer.Write(retStr)
         sr.Close()
+        Return True
     End Function
 
 End Class

@@ -42,7 +42,8 @@ Public Class ImageDisplay
 
     Dim _img As New Image
     _img.ImageUrl = ImagePath
-    If _img.Width.Value > Me.Width.Value Then _img.Width = Me.Width
+    ' The browser knows the image's width, so it caps the image at the panel's width.
+    If Not Me.Width.IsEmpty Then _img.Style("max-width") = Me.Width.ToString
 
     _img.RenderControl(writer)
   End Sub

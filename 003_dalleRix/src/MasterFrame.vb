@@ -52,26 +52,29 @@ Public Class MasterFrame
     Private ReadOnly Property StoreXDoc() As System.Xml.XmlDocument
         Get
             Dim fn As String = Me.MapPath(StoreFile)
-            If me.Page.Cache.Item("_storeCfg.xml") Is Nothing Then
-                Dim xdoc As New System.Xml.XmlDocument
+            ' The entry is read once, so one that expires meanwhile still gives this document.
+            Dim xdoc As System.Xml.XmlDocument = DirectCast(Me.Page.Cache.Item("_storeCfg.xml"), System.Xml.XmlDocument)
+            If xdoc Is Nothing Then
+                xdoc = New System.Xml.XmlDocument
                 xdoc.Load(fn)
                 ' TimeSpan.Zero turns off sliding expiration, so only the absolute
                 ' CACHING_TIME limit applies.
                 me.Page.Cache.Insert("_storeCfg.xml", xdoc, New CacheDependency(fn), DateTime.Now.AddMinutes(CACHING_TIME), TimeSpan.Zero, CacheItemPriority.Normal, AddressOf OnRemoveCallback)
             End If
-            Return DirectCast(Me.Page.Cache.Item("_storeCfg.xml"), System.Xml.XmlDocument)
+            Return xdoc
         End Get
     End Property
 
     Public ReadOnly Property SearchIdx() As System.Xml.XmlDocument
         Get
             Dim fn As String = Me.MapPath(SearchIdxFile)
-            If Me.Page.Cache.Item("_searchIdx.xml") Is Nothing Then
-                Dim xdoc As New System.Xml.XmlDocument
+            Dim xdoc As System.Xml.XmlDocument = DirectCast(Me.Page.Cache.Item("_searchIdx.xml"), System.Xml.XmlDocument)
+            If xdoc Is Nothing Then
+                xdoc = New System.Xml.XmlDocument
                 xdoc.Load(fn)
                 Me.Page.Cache.Insert("_searchIdx.xml", xdoc, New CacheDependency(fn), DateTime.Now.AddMinutes(CACHING_TIME), TimeSpan.Zero)
             End If
-            Return DirectCast(Me.Page.Cache.Item("_searchIdx.xml"), System.Xml.XmlDocument)
+            Return xdoc
         End Get
     End Property
 

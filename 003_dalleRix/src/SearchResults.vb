@@ -40,7 +40,7 @@ Public Class SearchResults
 			IsVisible = True
 			bCancelBubble = True
 		ElseIf cmd = "CLEAR_SEARCH_RESULTS" Then
-			Results.Clear()
+			If Results IsNot Nothing Then Results.Clear()
 			IsVisible = False
 			bCancelBubble = True
 		End If

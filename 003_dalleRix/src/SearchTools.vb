@@ -37,7 +37,8 @@ End Class
 
 ''' <summary>
 ''' ToString and the string constructor round-trip Score, Target, Label and Sample joined by "^".
-''' SearchString is not included, and no field may contain "^" or later parts shift.
+''' SearchString is not included. Label and Sample, texts from the documents, are URL-encoded, so
+''' a "^" in them stays in its field.
 ''' </summary>
 Public Class SearchResult
     Const SEPARATOR As Char = "^"c
@@ -67,16 +68,16 @@ Public Class SearchResult
         ' The first part must parse as an Integer, and fewer than four parts throws when indexing.
         Score = CType(aParams(0), Integer)
         Target = aParams(1)
-        Label = aParams(2)
-        Sample = aParams(3)
+        Label = HttpUtility.UrlDecode(aParams(2))
+        Sample = HttpUtility.UrlDecode(aParams(3))
     End Sub
 
     Public Overrides Function ToString() As String
         Return String.Format("{0}^{1}^{2}^{3}", _
                                    Score, _
                                    Target, _
-                                   Label, _
-                                   Sample _
+                                   HttpUtility.UrlEncode(Label), _
+                                   HttpUtility.UrlEncode(Sample) _
                                    )
     End Function
 

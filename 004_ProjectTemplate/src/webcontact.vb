@@ -153,7 +153,7 @@ Partial Public Class webcontact
         eMessage &= vbNewLine & GenerateQuoteText() & vbNewLine
 
         eMessage &= vbNewLine & "[Comments]" & vbNewLine
-        eMessage &= vbNewLine & txtComments.Text & vbNewLine
+        eMessage &= vbNewLine & cComments & vbNewLine
 
         ' The address is lowercased here, while the copy in the message body is uppercased.
         cEmail2 = txtEmail.Text.ToLower.Trim
@@ -174,13 +174,14 @@ Partial Public Class webcontact
             TimeStampStr = New TimeSpan(TimeOfDay.Ticks).TotalMinutes.ToString("0000")
         End If
 
-        MailNumber += 1
+        ' Taken in one step, so two requests at once never get the same number.
+        Dim mailNo As Integer = Threading.Interlocked.Increment(MailNumber)
 
         ' build the string
         sRet = "E"
         ' An example is "E0315-7-0810". MailNumber is shared by all sessions and starts again at 0
         ' when the application restarts.
-        sRet &= DateTime.Today.ToString("MMdd") & "-" & MailNumber.ToString
+        sRet &= DateTime.Today.ToString("MMdd") & "-" & mailNo.ToString
         sRet &= "-" & TimeStampStr
 
         Return sRet

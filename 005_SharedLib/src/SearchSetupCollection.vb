@@ -33,7 +33,7 @@ Public Class SearchSetupCollection
     ''' <returns>If not found, returns nothing</returns>
     Public Function FindByUID(ByVal sUID As String) As SearchSetupItem
         For Each item As SearchSetupItem In MyBase.List
-            If item.ItemName = sUID Then
+            If item.UID.ToString = sUID Then
                 Return item
             End If
         Next

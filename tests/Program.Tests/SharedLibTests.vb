@@ -1,7 +1,7 @@
 Imports SharedLib
 
 ''' <summary>
-''' The navigation targets and page names that the web site and the Designer share.
+''' The navigation targets, page names and search setup that the web site and the Designer share.
 ''' </summary>
 Public Class SharedLibTests
 
@@ -28,6 +28,15 @@ Public Class SharedLibTests
     Public Sub CreateVPAddressMakesALowerCasePageName()
         Assert.Equal("my-book---part-1.aspx", UtilityFunctions.CreateVPAddress(" My Book / Part 1"))
         Assert.Equal("a-b-c-d.aspx", UtilityFunctions.CreateVPAddress("A?B:C#D"))
+    End Sub
+
+    <Fact>
+    Public Sub SearchSetupFindsAnItemByItsUIDNotItsName()
+        Dim setup As New SearchSetupCollection
+        setup.Add(New SearchSetupItem(1, "2", ".//description"))
+        setup.Add(New SearchSetupItem(2, "Articles", ".//para"))
+        Assert.Equal("Articles", setup.FindByUID("2").ItemName)
+        Assert.Null(setup.FindByUID("3"))
     End Sub
 
 End Class

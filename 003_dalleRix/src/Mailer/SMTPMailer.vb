@@ -34,6 +34,7 @@ Namespace Mailer
                     .Subject = sSubject
                     .Body = sBody
                     .BodyFormat = mailFmt
+                    If copyToSelf Then .Cc = sFrom
                 End With
                 Web.Mail.SmtpMail.Send(mailMsg)
             Catch ex

@@ -85,6 +85,8 @@ Public Class DesignerJobTests
         Dim prj As WebProject = NewProject(_frm, "d4")
         Click(_frm.Menu, "File", "Save")
         Dim toc As TOCItemsCollection = Me.Toc(prj)
+        ContextClick(_frm, toc, "Paste")
+        Assert.Equal(4, toc.Nodes.Count)
         Assert.Equal({"Designer_0_02.TOCItem"}, MenuTexts(_frm, toc).Where(Function(t) t = "Add").Select(Function(t) CType(_frm.frmStore.ContextMenu1.MenuItems(0), MenuItem).MenuItems(0).Text).ToArray())
         ContextClick(_frm, toc, "Add", "Designer_0_02.TOCItem")
         Dim item As TOCItem = CType(toc.LastNode, TOCItem)
@@ -94,6 +96,7 @@ Public Class DesignerJobTests
         Assert.Equal("dc(5)", item.CommandTarget)
         Assert.Contains("already has the maximum number of Designer_0_02.Doc", MessageOf(Sub() ContextClick(_frm, item, "Add", "Designer_0_02.Doc"), "OK"))
         Assert.Equal(1, item.Nodes.Count)
+        Assert.Same(item, _frm.frmStore.TreeView1.SelectedNode)
 
         ContextClick(_frm, item, "Copy")
         ContextClick(_frm, toc, "Paste")

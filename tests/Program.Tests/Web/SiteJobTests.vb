@@ -102,11 +102,23 @@ Public Class SiteJobTests
         Assert.Contains("-- no items selected --", _c.Panel("13"))
         _c.PostBack("UPDATE_STATUS", "", "hello", "_pnlContentwebcontact1$txtName", "Ann")
         Assert.Contains("value=""Ann""", _c.Panel("13"))
+        File.WriteAllText(Path.Combine(_site.Folder, "second.ascx"), "<%@ Control Language=""vb"" %><p>Second form fields</p>")
+        WithStore(Function(cfg) cfg.Replace("</toc>", "<tocItem name=""Second form"" cmdName=""NAV"" cmdTarget=""dc(5)"" cmdParams="""" defaultImage="""" selectedImage="""" visible=""true"">" &
+                      "<doc uid=""5"" name=""second"" type=""WEB_CONTROL"" sourceFile=""./second.ascx"" templateFile="""" itemTemplateFile="""" itemsInRow=""1"" rowsPerPage=""1"" " &
+                      "vpSupport=""false"" vpAddress=""second.aspx"" keywords="""" description="""" title="""" helpText="""" /></tocItem></toc>"), "Second form",
+                  Sub()
+                      _c.PostBack("NAV", "dc(4)", "")
+                      _c.PostBack("NAV", "dc(5)", "")
+                      Assert.Contains("Second form fields", _c.Panel("13"))
+                      Assert.DoesNotContain("txtName", _c.Panel("13"))
+                  End Sub)
     End Sub
 
     <Fact>
     Public Sub W08_SearchListsScoredResultsAndClears()
         Assert.Contains("<option value=""Products"">", _c.Html)
+        _c.PostBack("CLEAR_SEARCH_RESULTS", "", "")
+        Assert.NotNull(_c.Panel("13"))
         _c.PostBack("SEARCH_CLICK", "", "", "search_txtsearch1", "lamp", "search_cbosearch1", "(All)")
         Assert.Contains("1) [products] x1: ...desk <B>lamp</B> with a flexible arm", _c.Panel("17"))
         Assert.True(_c.Has("NAV", "bk(1):dc(2):em(P100)", ""))
@@ -269,25 +281,42 @@ Public Class SiteJobTests
 
     <Fact>
     Public Sub W16_W17_AChangedStoreIsUsedAndAFailingPanelShowsItsErrorInRed()
+        WithStore(Function(cfg) cfg.Replace("Your Company", "Changed Inc").Replace("./mpSys/templates/news.xslt", "./mpSys/templates/missing.xslt").Replace("noLink=""false""", "noLink=""true""").
+                      Replace("<panel uid=""19""", "<panel uid=""19"" backgroundColor=""Yellow""").Replace(" templateFile=""./mpSys/templates/itemList.xslt""", ""), "Changed Inc<A HREF=",
+                  Sub()
+                      Assert.Contains("Changed Inc<A HREF=""http://www.sitebuilder.example/product.aspx""><IMG SRC=""mpSys/images/pxl.gif"" BORDER=""0""></A>", _c.Html)
+                      Assert.Matches("<P style=""color:red;"">Exception: .*missing\.xslt", _c.Panel("15"))
+                      Assert.Contains("Start here", _c.Panel("19"))
+                      Assert.Contains("background-color:Yellow", _c.Panel("19"))
+                      ' A list with no templateFile does not take the one of the doc before it.
+                      _c.PostBack("NAV", "dc(2)", "")
+                      Assert.DoesNotContain("Desk lamp", _c.Panel("13"))
+                  End Sub)
+        _c.Get("default.aspx")
+        Assert.Contains("<li>New cables in stock.</li>", _c.Panel("15"))
+    End Sub
+
+    ''' <summary>
+    ''' Runs the checks while the site uses the changed store (once its page shows the text seen),
+    ''' then puts the store back and waits until the site uses it again.
+    ''' </summary>
+    Private Sub WithStore(ByVal change As Func(Of String, String), ByVal seen As String, ByVal checks As Action)
         Dim cfg As String = Path.Combine(_site.Folder, "mpSys/_storeCfg.xml")
         Dim original As String = File.ReadAllText(cfg)
         Try
-            File.WriteAllText(cfg, original.Replace("Your Company", "Changed Inc").Replace("./mpSys/templates/news.xslt", "./mpSys/templates/missing.xslt").Replace("noLink=""false""", "noLink=""true"""))
+            File.WriteAllText(cfg, change(original))
             For i As Integer = 1 To 20
-                If _c.Get("default.aspx").Contains("Changed Inc<A HREF=") Then Exit For
+                If _c.Get("default.aspx").Contains(seen) Then Exit For
                 Threading.Thread.Sleep(250)
             Next
-            Assert.Contains("Changed Inc<A HREF=""http://www.sitebuilder.example/product.aspx""><IMG SRC=""mpSys/images/pxl.gif"" BORDER=""0""></A>", _c.Html)
-            Assert.Matches("<P style=""color:red;"">Exception: .*missing\.xslt", _c.Panel("15"))
-            Assert.Contains("Start here", _c.Panel("19"))
+            checks()
         Finally
             File.WriteAllText(cfg, original)
+            For i As Integer = 1 To 20
+                If Not New SiteClient().Get("default.aspx").Contains(seen) Then Exit For
+                Threading.Thread.Sleep(250)
+            Next
         End Try
-        For i As Integer = 1 To 20
-            If _c.Get("default.aspx").Contains("<li>New cables in stock.</li>") Then Exit For
-            Threading.Thread.Sleep(250)
-        Next
-        Assert.Contains("<li>New cables in stock.</li>", _c.Panel("15"))
     End Sub
 
 End Class
