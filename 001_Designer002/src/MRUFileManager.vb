@@ -44,13 +44,10 @@ Public Class MRUFileManager
   ''' </summary>
   Public Sub Save()
     _xdoc.LoadXml("<mru />")
-    Dim i As Integer = 0
     For Each pth As String In Me
-      If i = MAX_ITEMS Then Exit For
       Dim el As XmlElement = _xdoc.CreateElement("file")
       el.SetAttribute("name", pth)
       _xdoc.DocumentElement.AppendChild(el)
-      i += 1
     Next
     _xdoc.Save(_path)
   End Sub

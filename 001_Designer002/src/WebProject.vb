@@ -369,9 +369,6 @@ Public Class WebProject
           End While
           If s Is Nothing Then
             MsgBox("Cannot clone, error in the heading structure of " & PathToDefaultASPX, MsgBoxStyle.Exclamation)
-            sw.Close()
-            fs.Close()
-            sr.Close()
             Exit Sub
           Else
             ' For a list child the arguments are swapped. The parent doc supplies the meta data,

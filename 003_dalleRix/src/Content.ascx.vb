@@ -17,6 +17,7 @@ Imports System.Xml.Xsl
 Public Class Content
     Inherits BasePanel
 
+    ' The document whose control Load added on this request; Nothing when it added none.
     Private _preloadedDoc As BaseDoc
 
     ''' <summary>
@@ -49,7 +50,7 @@ Public Class Content
     Private Sub Content_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
         Dim dc As BaseDoc = MyManager.CurrentDoc
         If dc.DocType = BaseDoc.ENUM_DOC_TYPE.WEB_CONTROL Then
-            If Not MyManager.PreloadControl OrElse dc IsNot _preloadedDoc Then
+            If dc IsNot _preloadedDoc Then
                 ClientCell.Controls.Clear()
                 Dim webObj As UserControl = LoadUserControl(dc.SourceFile)
                 ClientCell.Controls.Add(webObj)
