@@ -100,10 +100,11 @@ Friend Module Ui
 
     ''' <summary>
     ''' Types a file name and Enter into the file dialog with this title once it opens: Mono's file
-    ''' dialogs are driven from the keyboard with xdotool, as a user types.
+    ''' dialogs are driven from the keyboard with xdotool, as a user types. The search is repeated,
+    ''' since one that meets a window closing meanwhile fails.
     ''' </summary>
     Public Sub TypeInto(ByVal title As String, ByVal text As String)
-        Process.Start(New ProcessStartInfo("sh", String.Format("-c ""w=$(timeout 30 xdotool search --sync --name '{0}' | head -n 1); sleep 1; " &
+        Process.Start(New ProcessStartInfo("sh", String.Format("-c ""for i in $(seq 150); do w=$(xdotool search --name '{0}' 2>/dev/null | head -n 1); [ -n \""$w\"" ] && break; sleep 0.2; done; sleep 1; " &
                                            "xdotool windowfocus --sync $w type --delay 20 '{1}'; xdotool key Return""", title, text)) With {.UseShellExecute = False})
     End Sub
 
