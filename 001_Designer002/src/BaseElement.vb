@@ -51,25 +51,25 @@ Public MustInherit Class BaseElement
     ''' </summary>
     Public Property MyStore() As Store
         Get
-            Return CType(_myStore, Store)
+            Return _myStore
         End Get
         Set(ByVal Value As Store)
-            _myStore = CType(Value, Store)
+            _myStore = Value
         End Set
     End Property
 
     Public Property TagName() As String
         Get
-            Return CStr(_tagName)
+            Return _tagName
         End Get
         Set(ByVal Value As String)
-            _tagName = CStr(Value)
+            _tagName = Value
         End Set
     End Property
 
     Friend Property IsEditMenuNeeded() As Boolean
         Get
-            Return CBool(_isEditMenuNeeded)
+            Return _isEditMenuNeeded
         End Get
         Set(ByVal Value As Boolean)
             _isEditMenuNeeded = Value
@@ -166,7 +166,7 @@ Public MustInherit Class BaseElement
                     DeleteFromTree()
                 End If
             Case BaseElement.ITEM_PROPERTIES
-                TreeView.SelectedNode = CType(Me, TreeNode)
+                TreeView.SelectedNode = Me
             Case BaseElement.ITEM_UP
                 MoveUp()
             Case BaseElement.ITEM_DOWN
@@ -195,7 +195,7 @@ Public MustInherit Class BaseElement
         ' On rejection a message is shown, the node is not added and False is returned.
         Select Case CanAccept(nde)
             Case ACCEPT_STATUS.STATUS_OK
-                Nodes.Add(CType(nde, TreeNode))
+                Nodes.Add(nde)
                 Expand()
                 If Not TreeView Is Nothing Then
                     TreeView.SelectedNode = nde
@@ -238,12 +238,10 @@ Public MustInherit Class BaseElement
     End Function
 
     Public Overridable Function AddNode(ByVal tp As Type) As BaseElement
-        Dim obj As Object
         Dim bn As BaseElement
 
         ' The type must be a BaseElement with a parameterless constructor, or this throws.
-        obj = Activator.CreateInstance(tp)
-        bn = CType(obj, BaseElement)
+        bn = CType(Activator.CreateInstance(tp), BaseElement)
         If TypeOf bn Is IObjectWithUID Then
             ' The UID is assigned before the node goes into the tree.
             CType(bn, IObjectWithUID).UID = MyStore.MyProject.GetUID(CType(bn, IObjectWithUID))
@@ -486,8 +484,8 @@ Public Overridable Function Validate() As Boolean
 
         beParent.Nodes.RemoveAt(iOldIndex)
         beParent.Nodes.RemoveAt(iNewIndex)
-        beParent.Nodes.Insert(iNewIndex, CType(beThis, TreeNode))
-        beParent.Nodes.Insert(iOldIndex, CType(bePrev, TreeNode))
+        beParent.Nodes.Insert(iNewIndex, beThis)
+        beParent.Nodes.Insert(iOldIndex, bePrev)
 
         ' Selects the moved node again after the remove and insert steps.
         beThis.TreeView.SelectedNode = beThis
@@ -512,8 +510,8 @@ Public Overridable Function Validate() As Boolean
 
         beParent.Nodes.RemoveAt(iNewIndex)
         beParent.Nodes.RemoveAt(iOldIndex)
-        beParent.Nodes.Insert(iOldIndex, CType(beNext, TreeNode))
-        beParent.Nodes.Insert(iNewIndex, CType(beThis, TreeNode))
+        beParent.Nodes.Insert(iOldIndex, beNext)
+        beParent.Nodes.Insert(iNewIndex, beThis)
 
         beThis.TreeView.SelectedNode = beThis
         beThis.MyStore.MyProject.IsDirty = True

@@ -31,10 +31,10 @@ Public Class Book
     ''' </summary>
     Public Property Name() As String Implements IObjectWithName.Name
         Get
-            Return CStr([Text])
+            Return [Text]
         End Get
         Set(ByVal Value As String)
-            [Text] = CStr(Value)
+            [Text] = Value
         End Set
     End Property
 

@@ -238,7 +238,7 @@ Public Class Doc
         MyBase.LoadAttributes(xn)
         ' Enum.Parse matches the member name case-sensitively, for example "WEB_CONTROL". An
         ' unknown name throws ArgumentException.
-        _documentType = CType(CInt(System.Enum.Parse(GetType(ENUM_DOC_TYPE), xn.Attributes("type").Value)), ENUM_DOC_TYPE)
+        _documentType = CType(System.Enum.Parse(GetType(ENUM_DOC_TYPE), xn.Attributes("type").Value), ENUM_DOC_TYPE)
         _sourceFile = xn.Attributes("sourceFile").Value
         _templateFile = xn.Attributes("templateFile").Value
         _itemTemplateFile = xn.Attributes("itemTemplateFile").Value

@@ -534,7 +534,7 @@ Public Class WebProject
       End If
       grp.DrawImage(img, 0, 0, width, height)
       grp.Dispose()
-      ParentForm.frmStore.ImageList1.Images.Add(CType(bmp, Image))
+      ParentForm.frmStore.ImageList1.Images.Add(bmp)
       img.Dispose()
     Catch ex As Exception
       ParentForm.UpdateLog(sAbsImageFile & " does not seem to be a vaild image file.")

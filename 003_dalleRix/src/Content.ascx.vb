@@ -143,13 +143,12 @@ Public Class Content
         Dim d2r As New Data2Render( _
             dc.DocumentElement.ChildNodes.Count, MyManager.CurrentPage, _
             dc.RowsPerPage, dc.TemplateFile, dc.ItemsInRow)
-        Dim xmlInput As XmlDocument = dc
         Dim i As Integer = 0
         sXsl = String.Empty
         Dim j As Integer
         ' Both bounds come from Data2Render and are inclusive.
-        For j = CType(d2r.CurrentLowIdx, Integer) To d2r.CurrentHighIdx
-            Dim nodeResult As XmlNode = xmlInput.DocumentElement.ChildNodes(j)
+        For j = d2r.CurrentLowIdx To d2r.CurrentHighIdx
+            Dim nodeResult As XmlNode = dc.DocumentElement.ChildNodes(j)
             i = i + 1
             sXsl = sXsl & nodeResult.OuterXml
             ' An ItemsInRow of 1 or less puts every item in its own group.

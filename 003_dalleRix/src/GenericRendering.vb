@@ -90,8 +90,7 @@ Public Class Data2Render
 
     Public ReadOnly Property MaxRow() As Integer
         Get
-            Dim rw As Integer = _totalNoOfItems \ ItemsPerPage
-            Return rw
+            Return _totalNoOfItems \ ItemsPerPage
         End Get
     End Property
 

@@ -308,7 +308,7 @@ Public Class MasterFrame
             ro = CInt(allInfo(0))
             co = CInt(allInfo(1))
             ' Example: Location "2:3" puts the panel in cell 3 of _tables(2).
-            _tables(ro).Rows(0).Cells(co).Controls.Add(DirectCast(bPnl, Control))
+            _tables(ro).Rows(0).Cells(co).Controls.Add(bPnl)
             _panels.Add(bPnl)
         Next
     End Sub

@@ -235,7 +235,6 @@ skipWord:
                                         si.SearchString = sWord Then
                                         'Duplicate: add this search to the current value of the cross-search-item search so that items that score higher on multiple search terms get a higher score
                                         'overall (and come out higher in the list of results)
-                                        si = CType(resArr.Item(i), SearchResult)
                                         si.Score += 1
                                         Exit For
                                     End If

@@ -60,7 +60,7 @@ Partial Public Class webcontact
         finalText &= "======================================================================" & vbNewLine
 
         For i As Integer = 0 To Items.Count - 1
-            anItem = CType(Items(i), CartItem)
+            anItem = Items(i)
             finalText &= (i + 1).ToString.PadRight(3)
             finalText &= anItem.ItemUID.PadRight(25)
             finalText &= anItem.ItemQty.ToString.PadLeft(10)
@@ -75,7 +75,7 @@ Partial Public Class webcontact
             finalText &= vbNewLine & "      " & anItem.ItemName & vbNewLine & vbNewLine
         Next
 
-        finalText &= "Total: " & CType(Items.Total, Double).ToString("###,##0.00") & vbNewLine & vbNewLine
+        finalText &= "Total: " & Items.Total.ToString("###,##0.00") & vbNewLine & vbNewLine
 
         Return finalText
     End Function
