@@ -5,7 +5,7 @@ Public Class TOCItemsCollection
   Inherits BaseElement
 
   Public Const TAG_NAME As String = "toc"
-  Public Const MAX_ITEMS As Integer = 2147483647
+  Public Const MAX_ITEMS As Integer = Integer.MaxValue
 
   Private _uid As String
 

@@ -72,13 +72,13 @@ Public Class WebProject
 
   ReadOnly Property PathToProjectFile() As String
     Get
-      Return _pathToProjectFolder & "\" & _projectName & "." & "mpcfg"
+      Return _pathToProjectFolder & "\" & _projectName & "." & SharedLib.PROJECT_FILE_EXT
     End Get
   End Property
 
   ReadOnly Property PathToStoreFile() As String
     Get
-      Return _pathToProjectFolder & "\" & "mpSys" & "\" & "_storeCfg.xml"
+      Return _pathToProjectFolder & "\" & SharedLib.STORE_CONFIG_FOLDER & "\" & SharedLib.STORE_FILE
     End Get
   End Property
 
@@ -90,13 +90,13 @@ Public Class WebProject
 
   ReadOnly Property PathToUIDsFile() As String
     Get
-      Return _pathToProjectFolder & "\" & "mpSys" & "\" & "_uids.xml"
+      Return _pathToProjectFolder & "\" & SharedLib.STORE_CONFIG_FOLDER & "\" & SharedLib.UIDS_FILE
     End Get
   End Property
 
   ReadOnly Property PathToSearchIndexFile() As String
     Get
-      Return _pathToProjectFolder & "\" & "mpSys" & "\" & "_searchIdx.xml"
+      Return _pathToProjectFolder & "\" & SharedLib.STORE_CONFIG_FOLDER & "\" & SharedLib.SEARCH_IDX_FILE
     End Get
   End Property
 
@@ -191,7 +191,7 @@ Public Class WebProject
     If Not PrepareProjectFolder() Then Exit Sub
     ' The store is loaded from the template's config, not from the copied project file. The
     ' project starts dirty so that it gets saved.
-    _myStore = CreateStoreObject(PathToProjectTemplateFolder & "\" & "mpSys" & "\" & "_storeCfg.xml")
+    _myStore = CreateStoreObject(PathToProjectTemplateFolder & "\" & SharedLib.STORE_CONFIG_FOLDER & "\" & SharedLib.STORE_FILE)
     _isDirty = True
   End Sub
 
@@ -431,7 +431,7 @@ Public Class WebProject
     s &= "<SCRIPT runat=""server"">" & vbCrLf
     ' Handles MyBase.Load is needed because the default page sets AutoEventWireup to false.
     s &= "  Sub Page_Load(sender As Object, e As EventArgs) handles mybase.Load" & vbCrLf
-    s &= String.Format("    Page.Session(""{0}"")=""{1}""", "STARTUP_TARGET_KEY", tgt.ToString) & vbCrLf
+    s &= String.Format("    Page.Session(""{0}"")=""{1}""", SharedLib.STARTUP_TARGET_KEY, tgt.ToString) & vbCrLf
     s &= "   End Sub" & vbCrLf
     s &= "</SCRIPT>" & vbCrLf
     'End Startup Script

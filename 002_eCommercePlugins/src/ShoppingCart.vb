@@ -18,13 +18,13 @@ Public Class ShoppingCart
     ''' </summary>
     Public Property Items() As CartItemsCollection
         Get
-            If (Page.Session("CART_ITEMS_KEY") Is Nothing) Then
-                Page.Session("CART_ITEMS_KEY") = New CartItemsCollection()
+            If (Page.Session(CartItemsCollection.CART_ITEMS_KEY) Is Nothing) Then
+                Page.Session(CartItemsCollection.CART_ITEMS_KEY) = New CartItemsCollection()
             End If
-            Return CType(Page.Session("CART_ITEMS_KEY"), CartItemsCollection)
+            Return CType(Page.Session(CartItemsCollection.CART_ITEMS_KEY), CartItemsCollection)
         End Get
         Set(ByVal Value As CartItemsCollection)
-            Page.Session("CART_ITEMS_KEY") = Value
+            Page.Session(CartItemsCollection.CART_ITEMS_KEY) = Value
         End Set
     End Property
 
@@ -59,13 +59,13 @@ Public Class ShoppingCart
             Dim bk As Book
             Dim doc As BaseDoc
             ' A "*" in the target means the book or document currently shown.
-            If (targInfo.BookUID = "*") Then
+            If (targInfo.BookUID = CommandTarget.DEFAULT_PARAMETER) Then
                 bk = MyManager.CurrentBook
             Else
                 bk = MyManager.Store.Item(targInfo.BookUID)
             End If
 
-            If (targInfo.DocUID = "*") Then
+            If (targInfo.DocUID = CommandTarget.DEFAULT_PARAMETER) Then
                 doc = MyManager.CurrentDoc
             Else
                 doc = bk.Item(targInfo.DocUID)

@@ -53,13 +53,13 @@ Public Class MasterFrame
         Get
             Dim fn As String = Me.MapPath(StoreFile)
             ' The entry is read once, so one that expires meanwhile still gives this document.
-            Dim xdoc As System.Xml.XmlDocument = DirectCast(Me.Page.Cache.Item("_storeCfg.xml"), System.Xml.XmlDocument)
+            Dim xdoc As System.Xml.XmlDocument = DirectCast(Me.Page.Cache.Item(SharedLib.STORE_FILE), System.Xml.XmlDocument)
             If xdoc Is Nothing Then
                 xdoc = New System.Xml.XmlDocument
                 xdoc.Load(fn)
                 ' TimeSpan.Zero turns off sliding expiration, so only the absolute
                 ' CACHING_TIME limit applies.
-                me.Page.Cache.Insert("_storeCfg.xml", xdoc, New CacheDependency(fn), DateTime.Now.AddMinutes(CACHING_TIME), TimeSpan.Zero, CacheItemPriority.Normal, AddressOf OnRemoveCallback)
+                me.Page.Cache.Insert(SharedLib.STORE_FILE, xdoc, New CacheDependency(fn), DateTime.Now.AddMinutes(CACHING_TIME), TimeSpan.Zero, CacheItemPriority.Normal, AddressOf OnRemoveCallback)
             End If
             Return xdoc
         End Get
@@ -68,11 +68,11 @@ Public Class MasterFrame
     Public ReadOnly Property SearchIdx() As System.Xml.XmlDocument
         Get
             Dim fn As String = Me.MapPath(SearchIdxFile)
-            Dim xdoc As System.Xml.XmlDocument = DirectCast(Me.Page.Cache.Item("_searchIdx.xml"), System.Xml.XmlDocument)
+            Dim xdoc As System.Xml.XmlDocument = DirectCast(Me.Page.Cache.Item(SharedLib.SEARCH_IDX_FILE), System.Xml.XmlDocument)
             If xdoc Is Nothing Then
                 xdoc = New System.Xml.XmlDocument
                 xdoc.Load(fn)
-                Me.Page.Cache.Insert("_searchIdx.xml", xdoc, New CacheDependency(fn), DateTime.Now.AddMinutes(CACHING_TIME), TimeSpan.Zero)
+                Me.Page.Cache.Insert(SharedLib.SEARCH_IDX_FILE, xdoc, New CacheDependency(fn), DateTime.Now.AddMinutes(CACHING_TIME), TimeSpan.Zero)
             End If
             Return xdoc
         End Get
@@ -240,13 +240,13 @@ Public Class MasterFrame
                 End If
             End If
 
-            If Me.Page.Session.Item("STARTUP_TARGET_KEY") Is Nothing Then
+            If Me.Page.Session.Item(SharedLib.STARTUP_TARGET_KEY) Is Nothing Then
                 CurrentBook = Store.Item(0)
                 CurrentDoc = CurrentBook.Item(0)
                 CurrentElementUID = String.Empty
                 CurrentPage = 0
             Else
-                Dim ct As New SharedLib.CommandTarget(CStr(Me.Page.Session.Item("STARTUP_TARGET_KEY")))
+                Dim ct As New SharedLib.CommandTarget(CStr(Me.Page.Session.Item(SharedLib.STARTUP_TARGET_KEY)))
                 ' This compares with the session position before overwriting it, so the page
                 ' resets only when the target is a different book or document.
                 If CurrentBook.UID <> ct.BookUID OrElse CurrentDoc.UID <> ct.DocUID Then
@@ -258,7 +258,7 @@ Public Class MasterFrame
                 CurrentDoc = CurrentBook.Item(ct.DocUID)
                 CurrentElementUID = ct.ElementUID
                 ' The startup target is used only once per session value.
-                Me.Page.Session.Item("STARTUP_TARGET_KEY") = Nothing
+                Me.Page.Session.Item(SharedLib.STARTUP_TARGET_KEY) = Nothing
             End If
             Me.LoadPanels()
         End If
@@ -343,11 +343,11 @@ Public Class MasterFrame
         Select Case cmd
             Case "NAV"
                 Dim crTarg As New SharedLib.CommandTarget(target)
-                If crTarg.BookUID <> "*" Then
+                If crTarg.BookUID <> SharedLib.CommandTarget.DEFAULT_PARAMETER Then
                     CurrentBook = Store.Item(crTarg.BookUID)
                     CurrentPage = 0
                 End If
-                If crTarg.DocUID <> "*" Then
+                If crTarg.DocUID <> SharedLib.CommandTarget.DEFAULT_PARAMETER Then
                     CurrentDoc = CurrentBook.Item(crTarg.DocUID)
                     CurrentPage = 0
                 End If
@@ -555,7 +555,7 @@ Public Class MasterFrame
     ''' IndexOutOfRangeException.
     ''' </summary>
     Public Sub RaisePostBackEvent(ByVal eventArgument As String) Implements System.Web.UI.IPostBackEventHandler.RaisePostBackEvent
-        Dim enVals() As String = eventArgument.Split("?"c)
+        Dim enVals() As String = eventArgument.Split(SharedLib.COMMAND_SEPARATOR)
         OnProcessCommand(enVals(0), enVals(1), enVals(2), False)
     End Sub
 

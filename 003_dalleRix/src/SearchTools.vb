@@ -150,7 +150,7 @@ Public Class SearchEngine
             For Each ssi As SharedLib.SearchSetupItem In _store.SearchSetup
                 ' "(All)" matches every setup item; otherwise only the item whose ItemName equals
                 ' filter.
-                If ssi.ItemName = filter OrElse filter = "(All)" Then
+                If ssi.ItemName = filter OrElse filter = Search.SEARCH_ALL Then
                     Dim iOrigSize As Integer = aResults.Count
                     GetResultsForSearchItem(aResults, ssi, sWord)
                     Dim iNewSize As Integer = aResults.Count

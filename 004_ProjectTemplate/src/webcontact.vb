@@ -115,14 +115,14 @@ Partial Public Class webcontact
     Public Property Items() As dalleRix.CartItemsCollection
         Get
             ' The cart is created on first use, so the getter never returns Nothing.
-            If Page.Session("CART_ITEMS_KEY") Is Nothing Then
-                Page.Session("CART_ITEMS_KEY") = New CartItemsCollection
+            If Page.Session(CartItemsCollection.CART_ITEMS_KEY) Is Nothing Then
+                Page.Session(CartItemsCollection.CART_ITEMS_KEY) = New CartItemsCollection
             End If
 
-            Items = CType(Page.Session("CART_ITEMS_KEY"), CartItemsCollection)
+            Items = CType(Page.Session(CartItemsCollection.CART_ITEMS_KEY), CartItemsCollection)
         End Get
         Set(ByVal Value As CartItemsCollection)
-            Page.Session("CART_ITEMS_KEY") = Value
+            Page.Session(CartItemsCollection.CART_ITEMS_KEY) = Value
         End Set
     End Property
 

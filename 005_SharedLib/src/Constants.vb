@@ -80,13 +80,13 @@ Public Class CommandTarget
         End If
         If Me.DocUID <> String.Empty Then
             If sRet <> String.Empty Then
-                sRet += ":"
+                sRet += PARAM_SEPARATOR
             End If
             sRet += String.Format("{0}({1})", DOC_PREFIX, Me.DocUID)
         End If
         If Me.ElementUID <> String.Empty Then
             If sRet <> String.Empty Then
-                sRet += ":"
+                sRet += PARAM_SEPARATOR
             End If
             sRet += String.Format("{0}({1})", ELEMENT_PREFIX, Me.ElementUID)
         End If
