@@ -135,7 +135,7 @@ Public Class Content
     ''' the base rendering.
     ''' </summary>
     Public Function GetData2Render(ByVal dc As ItemListDoc) As Data2Render
-        Dim sXsl As String
+        Dim sXml As String
 
         If dc Is Nothing Then Return Nothing
 
@@ -144,28 +144,28 @@ Public Class Content
             dc.DocumentElement.ChildNodes.Count, MyManager.CurrentPage, _
             dc.RowsPerPage, dc.TemplateFile, dc.ItemsInRow)
         Dim i As Integer = 0
-        sXsl = String.Empty
+        sXml = String.Empty
         Dim j As Integer
         ' Both bounds come from Data2Render and are inclusive.
         For j = d2r.CurrentLowIdx To d2r.CurrentHighIdx
             Dim nodeResult As XmlNode = dc.DocumentElement.ChildNodes(j)
             i = i + 1
-            sXsl = sXsl & nodeResult.OuterXml
+            sXml = sXml & nodeResult.OuterXml
             ' An ItemsInRow of 1 or less puts every item in its own group.
             If i >= d2r.ItemsInRow Then
                 Dim xmlOut As New XmlDocument()
-                sXsl = "<?xml version='1.0' encoding='utf-8'?><items>" & sXsl & "</items>"
-                xmlOut.LoadXml(sXsl)
+                sXml = "<?xml version='1.0' encoding='utf-8'?><items>" & sXml & "</items>"
+                xmlOut.LoadXml(sXml)
                 d2r.Add(xmlOut)
-                sXsl = String.Empty
+                sXml = String.Empty
                 i = 0
             End If
         Next
 
         ' Flushes the last partial row.
-        If sXsl <> String.Empty Then
+        If sXml <> String.Empty Then
             Dim xmlOut As New XmlDocument()
-            xmlOut.LoadXml("<?xml version='1.0' encoding='utf-8'?><items>" & sXsl & "</items>")
+            xmlOut.LoadXml("<?xml version='1.0' encoding='utf-8'?><items>" & sXml & "</items>")
             d2r.Add(xmlOut)
         End If
 
@@ -184,7 +184,7 @@ Public Class Content
         args.AddExtensionObject("urn:templateHelper", po)
 
         ' Paging bars appear only when there is more than one item and a positive page size.
-        Dim bDoPaging As Boolean = (d2r.TotalNoOfItems > 1 And d2r.ItemsPerPage > 0)
+        Dim bDoPaging As Boolean = (d2r.TotalNoOfItems > 1 And d2r.RowsPerPage > 0)
         If bDoPaging Then
             ' The top and bottom tables get different IDs ("0" and "1") so they don't clash.
             Dim _tbl As Table = CreatePagingTable(d2r, po, "0")

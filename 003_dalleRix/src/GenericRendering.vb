@@ -15,7 +15,7 @@ Public Class GenericRendering
     ''' </summary>
     Public Shared Function TransformAndRender(ByVal xmlFile As String, ByVal xsltFile As String, _
                     ByVal args As System.Xml.Xsl.XsltArgumentList, ByRef writer As System.Web.UI.HtmlTextWriter) As Boolean
-        Dim xPathDoc As xPathDocument
+        Dim xPathDoc As XPathDocument
         Try
             xPathDoc = New XPathDocument(xmlFile)
         Catch er As Exception
@@ -62,7 +62,7 @@ Public Class GenericRendering
 End Class
 
 ''' <summary>
-''' Paging math where one page holds ItemsPerPage * ItemsInRow items. Both must be positive, or
+''' Paging math where one page holds RowsPerPage * ItemsInRow items. Both must be positive, or
 ''' MaxPage throws DivideByZeroException. Example: 23 items with 4 and 3 gives a page size of 12
 ''' and MaxPage 1. Page 1 covers indexes 12 to 22.
 ''' </summary>
@@ -70,7 +70,7 @@ Public Class Data2Render
     Inherits CollectionBase
 
     Private _totalNoOfItems As Integer
-    Public ItemsPerPage As Integer
+    Public RowsPerPage As Integer
 
     Public ReadOnly Property TotalNoOfItems() As Integer
         Get
@@ -90,7 +90,7 @@ Public Class Data2Render
 
     Public ReadOnly Property MaxRow() As Integer
         Get
-            Return _totalNoOfItems \ ItemsPerPage
+            Return _totalNoOfItems \ RowsPerPage
         End Get
     End Property
 
@@ -98,9 +98,9 @@ Public Class Data2Render
         Get
             ' Fewer items than one page gives 0. An exact multiple gives one page less. For
             ' example, 24 items give 24\12 - 1 = 1.
-            If _totalNoOfItems < (ItemsPerPage * ItemsInRow) Then Return 0
-            Dim rw As Integer = _totalNoOfItems \ (ItemsPerPage * ItemsInRow)
-            If (_totalNoOfItems Mod (ItemsPerPage * ItemsInRow)) = 0 Then
+            If _totalNoOfItems < (RowsPerPage * ItemsInRow) Then Return 0
+            Dim rw As Integer = _totalNoOfItems \ (RowsPerPage * ItemsInRow)
+            If (_totalNoOfItems Mod (RowsPerPage * ItemsInRow)) = 0 Then
                 Return rw - 1
             Else
                 Return rw
@@ -111,13 +111,13 @@ Public Class Data2Render
 
     Public ReadOnly Property CurrentLowIdx() As Integer
         Get
-            Return _currentPage * ItemsPerPage * ItemsInRow
+            Return _currentPage * RowsPerPage * ItemsInRow
         End Get
     End Property
 
     Public ReadOnly Property CurrentHighIdx() As Integer
         Get
-            Dim highIdx As Integer = (ItemsPerPage * _itemsInRow) + CurrentLowIdx - 1
+            Dim highIdx As Integer = (RowsPerPage * _itemsInRow) + CurrentLowIdx - 1
             ' Caps the index at the last item. With zero items this returns -1, so a
             ' Low-to-High loop runs no times.
             If highIdx >= _totalNoOfItems Then highIdx = _totalNoOfItems - 1
@@ -126,11 +126,11 @@ Public Class Data2Render
     End Property
 
     Public Sub New(ByVal totNoOfItems As Integer, ByVal currPage As Integer, _
-                    ByVal itmsPerPage As Integer, ByVal tmplFile As String, ByVal itmsRow As Integer)
+                    ByVal rwsPerPage As Integer, ByVal tmplFile As String, ByVal itmsRow As Integer)
         _itemsInRow = itmsRow
         _totalNoOfItems = totNoOfItems
         _currentPage = currPage
-        Me.ItemsPerPage = itmsPerPage
+        Me.RowsPerPage = rwsPerPage
         Me.TemplateFile = tmplFile
     End Sub
 

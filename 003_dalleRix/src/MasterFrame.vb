@@ -291,16 +291,16 @@ Public Class MasterFrame
 
         Dim itm As [Object]
         Dim bPnl As BasePanel
-        Dim klName As String
+        Dim sTypeName As String
         Dim allInfo() As String
         Dim cTypePanel As System.Type
         Dim ro, co As Integer
         Dim xn As System.Xml.XmlNode
         For Each xn In pnlSetup.SelectNodes("panels/panel")
-            klName = xn.Attributes("type").Value
+            sTypeName = xn.Attributes("type").Value
             ' The "type" attribute must name a BasePanel subclass that Type.GetType can
             ' resolve and that has a parameterless constructor.
-            cTypePanel = Type.GetType(klName)
+            cTypePanel = Type.GetType(sTypeName)
             itm = Activator.CreateInstance(cTypePanel, BindingFlags.CreateInstance, Nothing, Nothing, Nothing)
             bPnl = DirectCast(itm, BasePanel)
             bPnl.ImportXMLNode(xn, Me, pnLayout)
@@ -419,8 +419,8 @@ Public Class MasterFrame
 
     ''' <summary>
     ''' Marks every table row that holds a visible panel, so Render writes only those rows. A
-    ''' panel's maxWidth applies only when no other cell in its row has visible panels. wdth is
-    ''' only compared with zero.
+    ''' panel's maxWidth applies only when no other cell in its row has visible panels.
+    ''' visibleElsewhere is only compared with zero.
     ''' </summary>
     Private Sub MasterFrame_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
         If _panels.Count < 1 Then Me.LoadPanels()
@@ -437,9 +437,9 @@ Public Class MasterFrame
                 _tableMarks(ro) = True
 
                 If bpanel.Options.Item("maxWidth") IsNot Nothing Then
-                    Dim wdth, maxW As Integer
+                    Dim visibleElsewhere, maxW As Integer
 
-                    wdth = 0
+                    visibleElsewhere = 0
                     maxW = CInt(bpanel.Options.Item("maxWidth"))
                     Dim j As Integer
                     For j = 0 To Me.Tables(ro).Rows(0).Cells.Count - 1
@@ -450,13 +450,13 @@ Public Class MasterFrame
                             ' Every control in a grid cell is cast to BasePanel. Cells hold
                             ' only the panels added by LoadPanels.
                             For Each bpanel2 In tc2.Controls
-                                If bpanel2.IsVisible Then wdth += tc2.Controls.Count
+                                If bpanel2.IsVisible Then visibleElsewhere += tc2.Controls.Count
                             Next
                         End If
 
                     Next
 
-                    If wdth = 0 Then
+                    If visibleElsewhere = 0 Then
                         bpanel.Width = System.Web.UI.WebControls.Unit.Pixel(maxW)
                     End If
                 End If

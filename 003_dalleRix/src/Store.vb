@@ -134,19 +134,19 @@ Public Class Store
     ''' </summary>
     Public Function GetNextTarget() As XmlNode
         'GLOG item #5500
-        Dim xnCurDoc As XmlNode = _masterFrame.CurrentDoc.MyXMLNode.ParentNode
-        Dim xnlTargets As XmlNodeList = xnCurDoc.SelectNodes("tocItem[@visible='true']")
+        Dim xnCurItem As XmlNode = _masterFrame.CurrentDoc.MyXMLNode.ParentNode
+        Dim xnlTargets As XmlNodeList = xnCurItem.SelectNodes("tocItem[@visible='true']")
 
         If Not xnlTargets Is Nothing AndAlso xnlTargets.Count > 0 Then
             Return xnlTargets.Item(0)
         Else
-            Dim xnNextTarget As XmlNode = xnCurDoc.SelectSingleNode("following-sibling::tocItem[@visible='true']")
+            Dim xnNextTarget As XmlNode = xnCurItem.SelectSingleNode("following-sibling::tocItem[@visible='true']")
             If xnNextTarget Is Nothing Then
                 'check parents
                 Do
-                    xnCurDoc = xnCurDoc.ParentNode
-                    xnNextTarget = xnCurDoc.SelectSingleNode("following-sibling::tocItem[@visible='true']")
-                Loop While xnNextTarget Is Nothing AndAlso xnCurDoc IsNot _masterFrame.CurrentBook.MyXMLNode
+                    xnCurItem = xnCurItem.ParentNode
+                    xnNextTarget = xnCurItem.SelectSingleNode("following-sibling::tocItem[@visible='true']")
+                Loop While xnNextTarget Is Nothing AndAlso xnCurItem IsNot _masterFrame.CurrentBook.MyXMLNode
             End If
             Return xnNextTarget
         End If
@@ -161,9 +161,9 @@ Public Class Store
     ''' </summary>
     Public Function GetPrevTarget() As XmlNode
         'GLOG item #5500
-        Dim xnCurDoc As XmlNode = _masterFrame.CurrentDoc.MyXMLNode.ParentNode
+        Dim xnCurItem As XmlNode = _masterFrame.CurrentDoc.MyXMLNode.ParentNode
 
-        Dim xnlPrev As XmlNodeList = xnCurDoc.SelectNodes("preceding-sibling::tocItem[@visible='true']")
+        Dim xnlPrev As XmlNodeList = xnCurItem.SelectNodes("preceding-sibling::tocItem[@visible='true']")
         Dim xnPrev As XmlNode
 
         If xnlPrev.Count > 0 Then
@@ -174,7 +174,7 @@ Public Class Store
                 xnlPrev = xnPrev.SelectNodes("tocItem[@visible='true']")
             Loop Until xnlPrev.Count = 0
         Else
-            xnPrev = xnCurDoc.SelectSingleNode("parent::tocItem[@visible='true']")
+            xnPrev = xnCurItem.SelectSingleNode("parent::tocItem[@visible='true']")
         End If
         Return xnPrev
     End Function
@@ -186,21 +186,21 @@ End Class
 ''' captured once at construction, so later selection changes are not reflected.
 ''' </summary>
 Public Class PostbackRefProvider
-    Private _panel As MasterFrame
+    Private _masterFrame As MasterFrame
     Private _selectedBookUID As String
     Private _selectedDocUID As String
 
-    Public Sub New(ByVal pnl As MasterFrame)
-        _panel = pnl
+    Public Sub New(ByVal mstFrame As MasterFrame)
+        _masterFrame = mstFrame
 
         ' CurrentBook and CurrentDoc must both be set, or this throws.
-        _selectedBookUID = pnl.CurrentBook.UID
-        _selectedDocUID = pnl.CurrentDoc.UID
+        _selectedBookUID = mstFrame.CurrentBook.UID
+        _selectedDocUID = mstFrame.CurrentDoc.UID
     End Sub
 
     Public Function getPostbackRef(ByVal cmd As String, ByVal target As String, ByVal params As String) As String
         Dim postbackRef As String
-        postbackRef = _panel.Page.GetPostBackEventReference(_panel, SharedLib.UtilityFunctions.ConvertArguments(cmd, target, params))
+        postbackRef = _masterFrame.Page.GetPostBackEventReference(_masterFrame, SharedLib.UtilityFunctions.ConvertArguments(cmd, target, params))
         ' A trailing semicolon lets the reference be followed by more script. An empty
         ' reference is left empty.
         If postbackRef <> String.Empty AndAlso postbackRef.Chars(postbackRef.Length - 1) <> ";"c Then
@@ -234,7 +234,7 @@ Public Class PostbackRefProvider
     ''' </summary>
     Public Function vpSupport() As Boolean
         'GLOG item #1956
-        Dim MyDoc As BaseDoc = _panel.CurrentDoc
+        Dim MyDoc As BaseDoc = _masterFrame.CurrentDoc
         If MyDoc Is Nothing OrElse MyDoc.MyXMLNode Is Nothing _
                     OrElse MyDoc.MyXMLNode.Attributes("vpSupport") Is Nothing Then
             'need to check for nothings -

@@ -29,8 +29,8 @@ Public Class Walker
         Dim ppRef As PostbackRefProvider
         ' The images that we'll use for the walker
         Dim imgBack As String
-        Dim imgRest As String
-        Dim imgHead As String
+        Dim imgCenter As String
+        Dim imgForward As String
 
         t = New System.Web.UI.WebControls.Table
         t.BorderStyle = WebControls.BorderStyle.None
@@ -55,8 +55,8 @@ Public Class Walker
         ' A missing option leaves the string Nothing, which VB treats as equal to String.Empty, so
         ' that image is skipped.
         If Options("iconBack") IsNot Nothing Then imgBack = Options("iconBack")
-        If Options("iconCenter") IsNot Nothing Then imgRest = Options("iconCenter")
-        If Options("iconForward") IsNot Nothing Then imgHead = Options("iconForward")
+        If Options("iconCenter") IsNot Nothing Then imgCenter = Options("iconCenter")
+        If Options("iconForward") IsNot Nothing Then imgForward = Options("iconForward")
 
 
         ' We have to construct the panel dynamically
@@ -72,21 +72,21 @@ Public Class Walker
         End If
 
         'cell for center image (or spacer lable)
-        If imgRest = String.Empty Then
+        If imgCenter = String.Empty Then
             Dim lbl As New Label
             lbl.Text = ""
             lbl.ForeColor = Drawing.Color.Gray
             t.Rows(0).Cells(1).Controls.Add(lbl)
         Else
             Dim img2 As New Image()
-            img2.ImageUrl = imgRest
+            img2.ImageUrl = imgCenter
             t.Rows(0).Cells(1).Controls.Add(img2)
             t.Rows(0).Cells(1).HorizontalAlign = HorizontalAlign.Center
         End If
 
-        If imgHead <> String.Empty Then
+        If imgForward <> String.Empty Then
             Dim img3 As New Image()
-            img3.ImageUrl = imgHead
+            img3.ImageUrl = imgForward
             img3.Style.Add("cursor", "hand")
             img3.Attributes.Add("onclick", ppRef.getPostbackRef("NAV_FORWARD", "", ""))
             img3.Attributes.Add("title", "Next page")
