@@ -253,7 +253,7 @@ Public Class TOCItem
                 SelectedImageIndex = SELECTED_IMAGE_INDEX
             End If
         Else
-            Dim nIndex As Integer = MyStore.MyProject.AddImageFile(MyStore.MyProject.ConvertPath2Absoulte(sFile))
+            Dim nIndex As Integer = MyStore.MyProject.AddImageFile(MyStore.MyProject.ConvertPath2Absolute(sFile))
             If nIndex >= 0 Then
                 If bDefault Then
                     ImageIndex = nIndex

@@ -271,10 +271,10 @@ Public Class Doc
     End Function
 
     ''' <summary>Let elments load inner text.  Example: document can load source file(s) here </summary>
-    ''' <param name="xnPanel">XmlNode to load inner text from</param>
+    ''' <param name="xnDoc">XmlNode to load inner text from</param>
     ''' <remarks>Document will load its search items here</remarks>
-    Friend Overrides Sub LoadInnerText(ByVal xnPanel As Xml.XmlNode)
-        Dim xnSearchItems As XmlNode = xnPanel.SelectSingleNode("search")
+    Friend Overrides Sub LoadInnerText(ByVal xnDoc As Xml.XmlNode)
+        Dim xnSearchItems As XmlNode = xnDoc.SelectSingleNode("search")
         If Not xnSearchItems Is Nothing Then
             Dim xsi As XmlNode
             For Each xsi In xnSearchItems.SelectNodes("searchItem")
@@ -296,7 +296,7 @@ Public Class Doc
             Dim xd As New XmlDocument, xn As XmlNode
             ' For an item list, each child of the source XML's root element maps to its own
             ' virtual page.
-            sFileToDelete = MyStore.MyProject.ConvertPath2Absoulte(Me.SourceFile)
+            sFileToDelete = MyStore.MyProject.ConvertPath2Absolute(Me.SourceFile)
             If System.IO.File.Exists(sFileToDelete) Then
                 xd.Load(sFileToDelete)
                 ' Only element children of the root are visited. The page name comes from the name
@@ -327,7 +327,7 @@ Public Class Doc
             Me.Treeview.SelectedNode = Me
             MsgBox("SourceFile property not set", MsgBoxStyle.Exclamation)
             Return False
-        ElseIf Not File.Exists(MyStore.MyProject.ConvertPath2Absoulte(SourceFile)) Then
+        ElseIf Not File.Exists(MyStore.MyProject.ConvertPath2Absolute(SourceFile)) Then
             Me.Treeview.SelectedNode = Me
             MsgBox("SourceFile does not exist", MsgBoxStyle.Exclamation)
             Return False
@@ -375,7 +375,7 @@ Public Class Doc
     ''' <summary>Handle element's Context Menu Item Click Event</summary>
     Private Sub OnMenuItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim mi As MenuItem = CType(sender, MenuItem)
-        Dim sTmp, sXSLTFile, sItemXSLTFile As String
+        Dim sEditor, sXSLTEditor, sItemXSLTEditor As String
 
         Select Case mi.Text
             ' The editor executable comes from appSettings. A missing key yields Nothing, and
@@ -386,15 +386,15 @@ Public Class Doc
                     Exit Sub
                 End If
                 If mi.Text = ITEM_EDIT_XML_SRC Then
-                    sTmp = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_XML_EDITOR")
+                    sEditor = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_XML_EDITOR")
                 ElseIf mi.Text = ITEM_EDIT_HTML_SRC Then
-                    sTmp = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_HTML_EDITOR")
+                    sEditor = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_HTML_EDITOR")
                 ElseIf mi.Text = ITEM_EDIT_WEBCONTROL_SRC Then
-                    sTmp = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_WEBCONTROL_EDITOR")
+                    sEditor = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_WEBCONTROL_EDITOR")
                 End If
                 ' The path is quoted so that a path with spaces reaches the editor as one
                 ' argument.
-                System.Diagnostics.Process.Start(sTmp, """" & MyStore.MyProject.ConvertPath2Absoulte(Me.SourceFile) & """")
+                System.Diagnostics.Process.Start(sEditor, """" & MyStore.MyProject.ConvertPath2Absolute(Me.SourceFile) & """")
 
             ' Document and list templates both open TemplateFile.
             Case ITEM_EDIT_TMPL, ITEM_EDIT_LIST_TMPL
@@ -402,16 +402,16 @@ Public Class Doc
                     MsgBox("TemplateFile property is not set", MsgBoxStyle.Exclamation)
                     Exit Sub
                 End If
-                sXSLTFile = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_XSLT_EDITOR")
-                System.Diagnostics.Process.Start(sXSLTFile, """" & MyStore.MyProject.ConvertPath2Absoulte(Me.TemplateFile) & """")
+                sXSLTEditor = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_XSLT_EDITOR")
+                System.Diagnostics.Process.Start(sXSLTEditor, """" & MyStore.MyProject.ConvertPath2Absolute(Me.TemplateFile) & """")
 
             Case ITEM_EDIT_ITEM_TMPL
                 If Me.ItemTemplateFile = String.Empty Then
                     MsgBox("ItemTemplate property is not set", MsgBoxStyle.Exclamation)
                     Exit Sub
                 End If
-                sItemXSLTFile = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_XSLT_EDITOR")
-                System.Diagnostics.Process.Start(sItemXSLTFile, """" & MyStore.MyProject.ConvertPath2Absoulte(Me.ItemTemplateFile) & """")
+                sItemXSLTEditor = System.Configuration.ConfigurationSettings.AppSettings.Item("DEFAULT_XSLT_EDITOR")
+                System.Diagnostics.Process.Start(sItemXSLTEditor, """" & MyStore.MyProject.ConvertPath2Absolute(Me.ItemTemplateFile) & """")
         End Select
         ' Reached only after an editor was started; the Exit Sub paths leave the dirty flag
         ' unchanged.

@@ -66,15 +66,15 @@ Public Class Panel
             If sa.Length <> 2 Then
                 sa = "0:0".Split(":"c)
             End If
-            Dim sTmp As String = sa(0).Trim
+            Dim sRow As String = sa(0).Trim
             ' Single-line If with an Else clause: a part of the wrong length gives "0", otherwise
             ' a non-digit character gives "0".
-            If sTmp.Length <> 1 Then sTmp = "0" _
-            Else If sTmp.Chars(0) < "0"c Or sTmp.Chars(0) > "9"c Then sTmp = "0"
-            Dim sTmp2 As String = sa(1).Trim
-            If sTmp2.Length <> 1 Then sTmp2 = "0" _
-            Else If sTmp2.Chars(0) < "0"c Or sTmp2.Chars(0) > "9"c Then sTmp2 = "0"
-            _location = sTmp + ":" + sTmp2
+            If sRow.Length <> 1 Then sRow = "0" _
+            Else If sRow.Chars(0) < "0"c Or sRow.Chars(0) > "9"c Then sRow = "0"
+            Dim sColumn As String = sa(1).Trim
+            If sColumn.Length <> 1 Then sColumn = "0" _
+            Else If sColumn.Chars(0) < "0"c Or sColumn.Chars(0) > "9"c Then sColumn = "0"
+            _location = sRow + ":" + sColumn
         End Set
     End Property
 
@@ -141,10 +141,10 @@ Public Class Panel
     <Category("Properties"), Browsable(True), Description("Image file to use as an icon for this panel"), Editor(GetType(UITE_ProjectImageFile), GetType(UITypeEditor))> _
     Public Property IconFile() As String
         Get
-            Return _IconFile
+            Return _iconFile
         End Get
         Set(ByVal Value As String)
-            _IconFile = Value
+            _iconFile = Value
         End Set
     End Property
 

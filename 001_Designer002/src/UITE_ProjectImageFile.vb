@@ -21,7 +21,7 @@ Public Class UITE_ProjectImageFile
     If str = String.Empty Then
       dlg1.InitialDirectory = prjStore.MyProject.PathToProjectFolder
     Else
-      dlg1.InitialDirectory = System.IO.Path.GetDirectoryName(prjStore.MyProject.ConvertPath2Absoulte(str))
+      dlg1.InitialDirectory = System.IO.Path.GetDirectoryName(prjStore.MyProject.ConvertPath2Absolute(str))
     End If
     dlg1.FileName = dlg1.InitialDirectory & "\*.*"
     If dlg1.ShowDialog = DialogResult.OK Then

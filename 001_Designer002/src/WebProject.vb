@@ -168,7 +168,7 @@ Public Class WebProject
     Return pth
   End Function
 
-  Public Function ConvertPath2Absoulte(ByVal pth As String) As String
+  Public Function ConvertPath2Absolute(ByVal pth As String) As String
     ' Reverses the relative form: ./img/a.gif becomes <folder>/img/a.gif, with this system's
     ' separator, so that other programs find the file too. An empty result returns empty instead
     ' of the bare folder.
@@ -223,11 +223,11 @@ Public Class WebProject
     If mgr.Find(_projectName) Is Nothing Then
       mgr.Create(_projectName, _pathToProjectFolder, _defaultASPXFile)
     End If
-    Dim fldr As String
-    fldr = String.Format("http://{0}/{1}", _serverName, _projectName)
+    Dim url As String
+    url = String.Format("http://{0}/{1}", _serverName, _projectName)
 
     ' Mono's shell execute does not reach the desktop's URL opener, so it is called by name.
-    Process.Start("xdg-open", fldr)
+    Process.Start("xdg-open", url)
   End Sub
 
   Public Function Validate() As Boolean
@@ -262,7 +262,7 @@ Public Class WebProject
       xdoc.Save(PathToStoreFile)
       ' The index and pages are built from the saved XML, so they match the store file on disk.
       CreateSearchIndex(xdoc)
-      CreateVirualPages(xdoc)
+      CreateVirtualPages(xdoc)
       _isDirty = False               'set to not dirty
       Return True
     Else
@@ -299,7 +299,7 @@ Public Class WebProject
     xdoci.Save(PathToSearchIndexFile)
   End Sub
 
-  Private Sub CreateVirualPages(ByVal xdoc As Xml.XmlDocument)
+  Private Sub CreateVirtualPages(ByVal xdoc As Xml.XmlDocument)
 
     ' An existing default page is kept, so manual edits to it survive later saves. If generating
     ' it fails, no pages are cloned.
@@ -338,17 +338,17 @@ Public Class WebProject
   End Sub
 
   Private Sub CloneDefaultASPX(ByVal xn As Xml.XmlNode, ByVal xne As Xml.XmlNode)
-    Dim fld As String
+    Dim pageName As String
     ' The name attribute is preferred and the uid is the fallback, so unnamed items still get a
     ' distinct page name.
     If xn.Attributes("name") Is Nothing Then
-      fld = xn.Attributes("uid").Value
+      pageName = xn.Attributes("uid").Value
     Else
-      fld = xn.Attributes("name").Value
+      pageName = xn.Attributes("name").Value
     End If
 
     Dim vp As String
-    vp = SharedLib.UtilityFunctions.CreateVPAddress(fld)
+    vp = SharedLib.UtilityFunctions.CreateVPAddress(pageName)
     ' Both the read and the write use windows-1252, matching the charset written in the
     ' generated META tag.
     Dim sr As New IO.StreamReader(PathToDefaultASPX, System.Text.Encoding.GetEncoding("windows-1252"))
@@ -394,7 +394,7 @@ Public Class WebProject
       ' Only top-level docs get here. Children are cloned with this doc as xne, so the recursion
       ' stops one level down.
       Dim xdoc As New Xml.XmlDocument
-      Dim pth As String = ConvertPath2Absoulte(xn.Attributes("sourceFile").Value)
+      Dim pth As String = ConvertPath2Absolute(xn.Attributes("sourceFile").Value)
       xdoc.Load(pth)
       Dim xnl As Xml.XmlNodeList = xdoc.DocumentElement.SelectNodes("child::*")
       For Each xne2 As Xml.XmlNode In xnl

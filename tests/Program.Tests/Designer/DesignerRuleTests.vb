@@ -43,8 +43,8 @@ Public Class DesignerRuleTests
         Dim prj As WebProject = NewProject(_frm, "r3")
         Assert.Equal("./mpSys/images/a.gif", prj.ConvertPath2Relative(prj.PathToProjectFolder & "/mpSys/images/a.gif"))
         Assert.Equal("./content/a.xml", prj.ConvertPath2Relative("./content\a.xml"))
-        Assert.Equal(prj.PathToProjectFolder & "/content/a.xml", prj.ConvertPath2Absoulte("./content/a.xml"))
-        Assert.Equal("", prj.ConvertPath2Absoulte("./"))
+        Assert.Equal(prj.PathToProjectFolder & "/content/a.xml", prj.ConvertPath2Absolute("./content/a.xml"))
+        Assert.Equal("", prj.ConvertPath2Absolute("./"))
         Dim result As String = Nothing
         Assert.Contains("Project files have to be located under the project folder", MessageOf(Sub() result = prj.ConvertPath2Relative("/elsewhere/a.gif"), "OK"))
         Assert.Equal("", result)
