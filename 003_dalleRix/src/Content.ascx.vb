@@ -191,9 +191,9 @@ Public Class Content
             _tbl.RenderControl(writer)
         End If
 
-        Dim xmlArr As XmlDocument
-        For Each xmlArr In d2r
-            GenericRendering.TransformAndRender(xmlArr, d2r.TemplateFile, args, writer)
+        Dim xmlRow As XmlDocument
+        For Each xmlRow In d2r
+            GenericRendering.TransformAndRender(xmlRow, d2r.TemplateFile, args, writer)
         Next
 
         If bDoPaging Then

@@ -364,20 +364,20 @@ Public Class MasterFrame
 
                 If xnT IsNot Nothing Then
                     cmd = xnT.Attributes("cmdName").Value
-                    Dim xdoc As System.Xml.XmlNode = xnT.SelectSingleNode("doc")
-                    If xdoc Is Nothing Then
+                    Dim xnDoc As System.Xml.XmlNode = xnT.SelectSingleNode("doc")
+                    If xnDoc Is Nothing Then
                         target = xnT.Attributes("cmdTarget").Value
                         ' The nested call gets a literal False for the ByRef flag, so this
                         ' level sets bCancelBubble itself.
                         Me.OnProcessCommand(cmd, target, params, False)
                         bCancelBubble = True
-                    ElseIf (xdoc.Attributes("vpSupport") Is Nothing) OrElse _
-                        (xdoc.Attributes("vpSupport").Value.ToLower <> "true") Then
+                    ElseIf (xnDoc.Attributes("vpSupport") Is Nothing) OrElse _
+                        (xnDoc.Attributes("vpSupport").Value.ToLower <> "true") Then
                         target = xnT.Attributes("cmdTarget").Value
                         Me.OnProcessCommand(cmd, target, params, False)
                         bCancelBubble = True
-                    ElseIf xdoc.Attributes("vpSupport").Value.ToLower = "true" Then
-                        Dim urlAddr As String = xdoc.Attributes("name").Value
+                    ElseIf xnDoc.Attributes("vpSupport").Value.ToLower = "true" Then
+                        Dim urlAddr As String = xnDoc.Attributes("name").Value
                         urlAddr = SharedLib.UtilityFunctions.CreateVPAddress(urlAddr)
                         ' Response.Redirect(url) ends the response, so nothing after it runs
                         ' for this request.

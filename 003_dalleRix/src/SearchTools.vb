@@ -12,8 +12,8 @@ Public Class SearchResultsCollection
         MyBase.New()
     End Sub
 
-    Public Sub Add(ByVal sstru As SearchResult)
-        List.Add(sstru)
+    Public Sub Add(ByVal result As SearchResult)
+        List.Add(result)
     End Sub
 
     Public Function Item(ByVal idx As Integer) As SearchResult
